@@ -154,7 +154,7 @@ namespace BasicDemo
                 {
                     // 枚举设备
                     var tempDeviceDic = new Dictionary<string, Camera>();
-                    var cardCount = _cardMgr.VkCpEnumCameraByType((uint)DeviceType.DeviceType_All);
+                    var cardCount = _cardMgr.VkCpEnumCameraByType((int)Device_Type.DeviceTypeAll);
 
                     // 遍历设备
                     for (var i = 0; i < cardCount; i++)
@@ -264,7 +264,7 @@ namespace BasicDemo
             }
 
             // 3. Set the grab mode (continuous acquisition)
-            ret = _currentCamera.VkCpSetGrabMode(GRAB_MODE.GRAB_MODE_CONTINUOUS);
+            ret = _currentCamera.VkCpSetGrabMode(GRAB_MODE.GRAB_MODE_CALLBACK);
             if (0 != ret)
             {
                 ShowErrorMsg("采集模式设置失败", ret);
@@ -617,7 +617,7 @@ namespace BasicDemo
                     if (0 == ret)
                     {
                         // Check if node is enumeration type
-                        if (Info.type == Feature_Type.IFEATURE_TYPE_ENUM)
+                        if (Info.type == Feature_Type.IEnumeration)
                         {
                             // Needs an item chosen from the list; typed text alone leaves
                             // SelectedItem null.
@@ -1000,6 +1000,7 @@ namespace BasicDemo
             /// The form travels as its window handle so callbacks on the SDK thread can look it up
             /// with FromHandle; a null lookup means the window is gone.
             /// </summary>
+            [MarshalAs(UnmanagedType.IUnknown)]
             public Camera camera;
             public IntPtr form;
         }

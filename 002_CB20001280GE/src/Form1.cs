@@ -215,7 +215,7 @@ namespace CB2000_1280GE
             }
 
             //设置CHUNK采集模式
-            iRet = _currentCamera.VkCpSetGrabMode(GRAB_MODE.CHUNK_MODE);
+            iRet = _currentCamera.VkCpSetGrabMode(GRAB_MODE.GRAB_MODE_CALLBACK);
             if (iRet != 0)
             {
                 ShowErrorMsg("采集模式设置失败", iRet);
@@ -830,7 +830,7 @@ namespace CB2000_1280GE
                 {
                     // The value is written only when the node reports an enumeration type. Any
                     // other type is reported with code -1.
-                    if (infoForRead.type == Feature_Type.FEATURE_ENUMERATION)
+                    if (infoForRead.type == Feature_Type.IEnumeration)
                     {
                         //设置参数值
                         iRet = dev.VkCpSetFeatureEnum(feature, box.SelectedItem.ToString());
@@ -945,6 +945,7 @@ namespace CB2000_1280GE
         /// </summary>
         private struct tmpContext
         {
+            [MarshalAs(UnmanagedType.IUnknown)]
             public Camera camera;
             public IntPtr form;
         }

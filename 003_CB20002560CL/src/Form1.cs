@@ -243,7 +243,7 @@ namespace CB2000_2560CL
             }
 
             // 采集模式
-            reslut = _currentSGCard.VkCpSetGrabMode(VisionKitApi.GRAB_MODE.CONTINUS_MODE);
+            reslut = _currentSGCard.VkCpSetGrabMode(VisionKitApi.GRAB_MODE.GRAB_MODE_CALLBACK);
             if (reslut != 0)
             {
                 ShowErrorMsg("采集模式设置失败", reslut);
@@ -251,7 +251,7 @@ namespace CB2000_2560CL
             }
 
             // 初始化内存池
-            reslut = _currentSGCard.VkCpMemoryPoolInit(50, VisionKitApi.POOL_TYPE.POOL_TYPE_MALLOC);
+            reslut = _currentSGCard.VkCpMemoryPoolInit(50, VisionKitApi.POOL_TYPE.EASY_MEMORY_POOL);
             if (reslut != 0)
             {
                 ShowErrorMsg("初始化图像内存池失败", reslut);
@@ -1102,7 +1102,7 @@ namespace CB2000_2560CL
                 int result = dev.VkCpGetFeatureInfo(feature, ref featureInfo);
                 if (result == 0)
                 {
-                    if (featureInfo.type == VisionKitApi.Feature_Type.VKFT_ENUM)
+                    if (featureInfo.type == VisionKitApi.Feature_Type.IEnumeration)
                     {
                         // The selected item is written, not the typed text.
                         result = dev.VkCpSetFeatureEnum(feature, box.SelectedItem.ToString());
@@ -1267,6 +1267,7 @@ namespace CB2000_2560CL
         /// </summary>
         private struct tmpContext
         {
+            [MarshalAs(UnmanagedType.IUnknown)]
             public VisionKitApi.Camera camera;
             public IntPtr form;
         }

@@ -198,6 +198,16 @@ namespace VisionKitApi
         DeviceTypeAll = 0xffff,//!< Device type:all | 全部
     }
 
+    /// <summary>
+    /// CAMERA_TYPE_COUNT passed to VkCpEnumCameraByType lists every device; IF_TYPE_CAMERALINK is
+    /// what VkCpGetCameraType answers for a Camera Link frame-grabber card.
+    /// </summary>
+    public enum CAMERA_TYPE
+    {
+        IF_TYPE_CAMERALINK = 2,
+        CAMERA_TYPE_COUNT = 0xffff,
+    }
+
     /// IMAGETYPE
     public enum IMAGETYPE
     {
