@@ -41,51 +41,51 @@ Public Class Camera
 
     Private Declare Function VkGetCameraStatistics Lib "VisionKitApi.dll" (camera As IntPtr, ByRef statis As STATISTICS) As Integer
 
-    Private Declare Function VkConfigSave Lib "VisionKitApi.dll" (camera As IntPtr, ByRef filename As String) As Integer
+    Private Declare Function VkConfigSave Lib "VisionKitApi.dll" (camera As IntPtr, ByVal filename As String) As Integer
 
-    Private Declare Function VkConfigLoad Lib "VisionKitApi.dll" (camera As IntPtr, ByRef filename As String) As Integer
+    Private Declare Function VkConfigLoad Lib "VisionKitApi.dll" (camera As IntPtr, ByVal filename As String) As Integer
 
     Private Declare Function VkReadAddressValue Lib "VisionKitApi.dll" (camera As IntPtr, pBuffer As IntPtr, addr As Long, length As Long) As Integer
 
     Private Declare Function VkWriteAddressValue Lib "VisionKitApi.dll" (camera As IntPtr, pBuffer As IntPtr, addr As Long, length As Long) As Integer
 
-    Private Declare Function VkGetFeatureType Lib "VisionKitApi.dll" (camera As IntPtr, ByRef featureName As String, ByRef featureType As FeatureType) As Integer
+    Private Declare Function VkGetFeatureType Lib "VisionKitApi.dll" (camera As IntPtr, ByVal featureName As String, ByRef featureType As FeatureType) As Integer
 
-    Private Declare Function VkGetFeatureAccessMode Lib "VisionKitApi.dll" (camera As IntPtr, ByRef featureName As String, ByRef accessMode As EnumFeatureAccessMode) As Integer
+    Private Declare Function VkGetFeatureAccessMode Lib "VisionKitApi.dll" (camera As IntPtr, ByVal featureName As String, ByRef accessMode As EnumFeatureAccessMode) As Integer
 
-    Private Declare Function VkGetFeatureIntRange Lib "VisionKitApi.dll" (camera As IntPtr, ByRef featureName As String, ByRef min As ULong, ByRef max As ULong) As Integer
+    Private Declare Function VkGetFeatureIntRange Lib "VisionKitApi.dll" (camera As IntPtr, ByVal featureName As String, ByRef min As ULong, ByRef max As ULong) As Integer
 
-    Private Declare Function VkGetFeatureIntStep Lib "VisionKitApi.dll" (camera As IntPtr, ByRef featureName As String, ByRef steps As ULong) As Integer
+    Private Declare Function VkGetFeatureIntStep Lib "VisionKitApi.dll" (camera As IntPtr, ByVal featureName As String, ByRef steps As ULong) As Integer
 
-    Private Declare Function VkGetFeatureInt Lib "VisionKitApi.dll" (camera As IntPtr, ByRef featureName As String, ByRef featureValue As ULong) As Integer
+    Private Declare Function VkGetFeatureInt Lib "VisionKitApi.dll" (camera As IntPtr, ByVal featureName As String, ByRef featureValue As ULong) As Integer
 
-    Private Declare Function VkSetFeatureInt Lib "VisionKitApi.dll" (camera As IntPtr, ByRef featureName As String, featureValue As ULong) As Integer
+    Private Declare Function VkSetFeatureInt Lib "VisionKitApi.dll" (camera As IntPtr, ByVal featureName As String, featureValue As ULong) As Integer
 
-    Private Declare Function VkGetFeatureBoolean Lib "VisionKitApi.dll" (camera As IntPtr, ByRef featureName As String, ByRef featureValue As UInteger) As Integer
+    Private Declare Function VkGetFeatureBoolean Lib "VisionKitApi.dll" (camera As IntPtr, ByVal featureName As String, ByRef featureValue As UInteger) As Integer
 
-    Private Declare Function VkSetFeatureBoolean Lib "VisionKitApi.dll" (camera As IntPtr, ByRef featureName As String, featureValue As UInteger) As Integer
+    Private Declare Function VkSetFeatureBoolean Lib "VisionKitApi.dll" (camera As IntPtr, ByVal featureName As String, featureValue As UInteger) As Integer
 
-    Private Declare Function VkGetFeatureDoubleRange Lib "VisionKitApi.dll" (camera As IntPtr, ByRef featureName As String, ByRef min As Double, ByRef max As Double) As Integer
+    Private Declare Function VkGetFeatureDoubleRange Lib "VisionKitApi.dll" (camera As IntPtr, ByVal featureName As String, ByRef min As Double, ByRef max As Double) As Integer
 
-    Private Declare Function VkGetFeatureDoubleStep Lib "VisionKitApi.dll" (camera As IntPtr, ByRef featureName As String, ByRef steps As Double) As Integer
+    Private Declare Function VkGetFeatureDoubleStep Lib "VisionKitApi.dll" (camera As IntPtr, ByVal featureName As String, ByRef steps As Double) As Integer
 
-    Private Declare Function VkGetFeatureDouble Lib "VisionKitApi.dll" (camera As IntPtr, ByRef featureName As String, ByRef featureValue As Double) As Integer
+    Private Declare Function VkGetFeatureDouble Lib "VisionKitApi.dll" (camera As IntPtr, ByVal featureName As String, ByRef featureValue As Double) As Integer
 
-    Private Declare Function VkSetFeatureDouble Lib "VisionKitApi.dll" (camera As IntPtr, ByRef featureName As String, featureValue As Double) As Integer
+    Private Declare Function VkSetFeatureDouble Lib "VisionKitApi.dll" (camera As IntPtr, ByVal featureName As String, featureValue As Double) As Integer
 
-    Private Declare Function VkGetFeatureMaxLengthString Lib "VisionKitApi.dll" (camera As IntPtr, ByRef featureName As String, ByRef length As ULong) As Integer
+    Private Declare Function VkGetFeatureMaxLengthString Lib "VisionKitApi.dll" (camera As IntPtr, ByVal featureName As String, ByRef length As ULong) As Integer
 
-    Private Declare Function VkGetFeatureString Lib "VisionKitApi.dll" (camera As IntPtr, ByRef featureName As String, featureValue As Byte()) As Integer
+    Private Declare Function VkGetFeatureString Lib "VisionKitApi.dll" (camera As IntPtr, ByVal featureName As String, featureValue As Byte()) As Integer
 
-    Private Declare Function VkSetFeatureString Lib "VisionKitApi.dll" (camera As IntPtr, ByRef featureName As String, ByRef featureValue As String) As Integer
+    Private Declare Function VkSetFeatureString Lib "VisionKitApi.dll" (camera As IntPtr, ByVal featureName As String, ByVal featureValue As String) As Integer
 
-    Private Declare Function VkGetFeatureEnum Lib "VisionKitApi.dll" (camera As IntPtr, ByRef featureName As String, featureValue As Byte()) As Integer
+    Private Declare Function VkGetFeatureEnum Lib "VisionKitApi.dll" (camera As IntPtr, ByVal featureName As String, featureValue As Byte()) As Integer
 
-    Private Declare Function VkSetFeatureEnum Lib "VisionKitApi.dll" (camera As IntPtr, ByRef featureName As String, ByRef featureValue As String) As Integer
+    Private Declare Function VkSetFeatureEnum Lib "VisionKitApi.dll" (camera As IntPtr, ByVal featureName As String, ByVal featureValue As String) As Integer
 
-    Private Declare Function VkGetFeatureEnumArray Lib "VisionKitApi.dll" (camera As IntPtr, ByRef featureName As String, enumarray As IntPtr, ByRef enumCount As Integer) As Integer
+    Private Declare Function VkGetFeatureEnumArray Lib "VisionKitApi.dll" (camera As IntPtr, ByVal featureName As String, enumarray As IntPtr, ByRef enumCount As Integer) As Integer
 
-    Private Declare Function VkExecuteFeatureCommand Lib "VisionKitApi.dll" (camera As IntPtr, ByRef featureName As String) As Integer
+    Private Declare Function VkExecuteFeatureCommand Lib "VisionKitApi.dll" (camera As IntPtr, ByVal featureName As String) As Integer
 
     Private Declare Function VkGetRootNode Lib "VisionKitApi.dll" (camera As IntPtr) As IntPtr
 
@@ -118,7 +118,8 @@ Public Class Camera
         StaticCallbacks.UnregisterCallback(m_camera)
         m_isCallbackRegistered = False
         ' The native side receives the shared disconnect delegate from StaticCallbacks. That
-        ' delegate stays reachable while native code holds it.
+        ' delegate stays reachable while native code holds it, and hands the event on to callback.
+        StaticCallbacks.RegisterDisconnectCallback(context, callback)
         Return VkConnectCamera(m_camera, StaticCallbacks.GetDisconnectCallback(), context)
     End Function
 
