@@ -903,6 +903,44 @@ namespace CB2000_2560CL
         // 设备断开回调
         private void SGDisConnectCallback(uint uevent, IntPtr context)
         {
+            // 解析上下文
+            tmpContext disConnContext = (tmpContext)Marshal.PtrToStructure(context, typeof(tmpContext));
+            Form1 form = Control.FromHandle(disConnContext.form) as Form1;
+            if (form == null || form._currentSGCard != disConnContext.camera)
+            {
+                Marshal.FreeHGlobal(context);
+                return;
+            }
+
+            // 更新UI：采集卡断开后清空采集卡列表并释放所有设备，需重新枚举
+            form.BeginInvoke(new Action(() =>
+            {
+                Marshal.FreeHGlobal(context);
+                if (form._connectContextPtr == context)
+                {
+                    form._connectContextPtr = IntPtr.Zero;
+                }
+                if (form._grabContextPtr != IntPtr.Zero)
+                {
+                    Marshal.FreeHGlobal(form._grabContextPtr);
+                    form._grabContextPtr = IntPtr.Zero;
+                }
+
+                ShowErrorMsg("采集卡连接断开", -1);
+
+                sgListBox.Items.Clear();
+                foreach (var item in _deviceDic.Values)
+                {
+                    if (item.VkCpIsConnected())
+                    {
+                        item.VkCpDisconnectCamera();
+                    }
+                    item.VkCpCameraRelease();
+                }
+                _deviceDic.Clear();
+
+                UpdateUI();
+            }));
         }
 
         /// <summary>
