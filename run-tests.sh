@@ -8,6 +8,6 @@ runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tool
 status=0
 for tests in tests/CSharp/bin/Debug/VisionKitDemos.Tests.dll tests/VB/bin/Debug/VisionKitApiVB.Tests.dll; do
   [ -f "$tests" ] || continue
-  (cd "$(dirname "$tests")" && MONO_IOMAP=all xvfb-run -a mono "$runner" "$(basename "$tests")" -noappdomain -parallel none) || status=1
+  (cd "$(dirname "$tests")" && xvfb-run -a mono "$runner" "$(basename "$tests")" -noappdomain -parallel none) || status=1
 done
 exit $status
