@@ -903,44 +903,8 @@ namespace CB2000_2560CL
         // 设备断开回调
         private void SGDisConnectCallback(uint uevent, IntPtr context)
         {
-            // 解析上下文
-            tmpContext disConnContext = (tmpContext)Marshal.PtrToStructure(context, typeof(tmpContext));
-            Form1 form = Control.FromHandle(disConnContext.form) as Form1;
-            if (form == null || form._currentSGCard != disConnContext.camera)
-            {
-                Marshal.FreeHGlobal(context);
-                return;
-            }
-
-            // 更新UI：采集卡断开后清空采集卡列表并释放所有设备，需重新枚举
-            form.BeginInvoke(new Action(() =>
-            {
-                Marshal.FreeHGlobal(context);
-                if (form._connectContextPtr == context)
-                {
-                    form._connectContextPtr = IntPtr.Zero;
-                }
-                if (form._grabContextPtr != IntPtr.Zero)
-                {
-                    Marshal.FreeHGlobal(form._grabContextPtr);
-                    form._grabContextPtr = IntPtr.Zero;
-                }
-
-                ShowErrorMsg("采集卡连接断开", -1);
-
-                sgListBox.Items.Clear();
-                foreach (var item in _deviceDic.Values)
-                {
-                    if (item.VkCpIsConnected())
-                    {
-                        item.VkCpDisconnectCamera();
-                    }
-                    item.VkCpCameraRelease();
-                }
-                _deviceDic.Clear();
-
-                UpdateUI();
-            }));
+            // 采集卡断开与相机断开处理相同
+            CamDisConnectCallback(uevent, context);
         }
 
         /// <summary>
@@ -952,9 +916,9 @@ namespace CB2000_2560CL
             // 解析上下文
             tmpContext disConnContext = (tmpContext)Marshal.PtrToStructure(context, typeof(tmpContext));
             // FromHandle returns null once the window handle is gone. In that case, or when the
-            // camera is no longer current, only the context is freed.
+            // device is neither the current camera nor the current card, only the context is freed.
             Form1 form = Control.FromHandle(disConnContext.form) as Form1;
-            if (form == null || form._currentCamera != disConnContext.camera)
+            if (form == null || (form._currentCamera != disConnContext.camera && form._currentSGCard != disConnContext.camera))
             {
                 // 释放上下文
                 Marshal.FreeHGlobal(context);
@@ -977,8 +941,9 @@ namespace CB2000_2560CL
 
                 ShowErrorMsg("相机连接断开", -1);
 
-                // 清空相机列表
+                // 清空相机和采集卡列表
                 camListBox.Items.Clear();
+                sgListBox.Items.Clear();
 
                 // 释放之前的所有相机
                 foreach (var item in _deviceDic.Values)

@@ -137,7 +137,7 @@ namespace VisionKitDemos.Tests
             Click(form, "sgConnectBtn_Click");
             Environment.SetEnvironmentVariable("VISIONKIT_STUB_DROP_AFTER", "2");
             var boxes = Boxes(() => Click(form, "startGrabBtn_Click"), 1500);
-            Assert.Contains("采集卡连接断开: Error = 0xFFFFFFFFFFFFFFFF", boxes);
+            Assert.Contains("相机连接断开: Error = 0xFFFFFFFFFFFFFFFF", boxes);
             Assert.Empty(Get<ComboBox>(form, "sgListBox").Items);
             Assert.Equal("Disconnected", Get<Label>(form, "sgStatusTip").Text);
         }
