@@ -19,6 +19,7 @@ namespace VisionKitDemos.Tests
 
         public void Dispose()
         {
+            Environment.SetEnvironmentVariable("VISIONKIT_STUB_DROP_AFTER", null);
             form.Close();
             form.Dispose();
         }
@@ -100,6 +101,15 @@ namespace VisionKitDemos.Tests
             Click(form, "stopGrabBtn_Click");
             Choose("triModeCombo", "Off");
             Click(form, "setParamBtn_Click");
+        }
+
+        [Fact]
+        public void LostConnectionShowsItsBoxAndClearsTheList()
+        {
+            Environment.SetEnvironmentVariable("VISIONKIT_STUB_DROP_AFTER", "2");
+            var boxes = Boxes(() => Click(form, "startGrabBtn_Click"), 1500);
+            Assert.Contains("相机连接断开: Error = 0xFFFFFFFFFFFFFFFF", boxes);
+            Assert.Empty(Get<ComboBox>(form, "devListBox").Items);
         }
     }
 }
