@@ -26,12 +26,6 @@ namespace VisionKitDemos.Tests
 
         private string Status => Get<Label>(form, "imgLabelTip").Text;
 
-        private void Choose(string combo, string entry)
-        {
-            ComboBox box = Get<ComboBox>(form, combo);
-            box.SelectedIndex = box.FindString(entry);
-        }
-
         [Fact]
         public void EnumerateListsTheGigECamerasAndConnectFillsEveryFeature()
         {
@@ -49,9 +43,9 @@ namespace VisionKitDemos.Tests
         [Fact]
         public void TriggerSourceFollowsHardwareTriggerAndRoiBoxesFollowRoiEnable()
         {
-            Choose("triModeCombo", "HardwareTrigger");
+            Choose(form, "triModeCombo", "HardwareTrigger");
             Assert.True(Get<ComboBox>(form, "triSourceCombo").Enabled);
-            Choose("triModeCombo", "SoftwareTrigger");
+            Choose(form, "triModeCombo", "SoftwareTrigger");
             Assert.False(Get<ComboBox>(form, "triSourceCombo").Enabled);
 
             Get<CheckBox>(form, "roiEnableCheck").Checked = true;
@@ -68,7 +62,7 @@ namespace VisionKitDemos.Tests
             Get<CheckBox>(form, "roiEnableCheck").Checked = true;
             Get<TextBox>(form, "widthText").Text = "320";
             Get<TextBox>(form, "offsetXText").Text = "64";
-            Choose("flipModeCombo", "Vertical");
+            Choose(form, "flipModeCombo", "Vertical");
             Assert.Empty(Boxes(() => Click(form, "setParamBtn_Click")));
             Assert.Equal("320", Get<TextBox>(form, "widthText").Text);
             Assert.Equal("64", Get<TextBox>(form, "offsetXText").Text);
@@ -77,7 +71,7 @@ namespace VisionKitDemos.Tests
 
             Get<TextBox>(form, "widthText").Text = "640";
             Get<TextBox>(form, "offsetXText").Text = "0";
-            Choose("flipModeCombo", "None");
+            Choose(form, "flipModeCombo", "None");
             Click(form, "setParamBtn_Click");
             Get<CheckBox>(form, "roiEnableCheck").Checked = false;
             Click(form, "setParamBtn_Click");
@@ -86,7 +80,7 @@ namespace VisionKitDemos.Tests
         [Fact]
         public void SoftwareTriggerAndMultiFrameSendFramesWhileTheTriggerIsOn()
         {
-            Choose("triModeCombo", "SoftwareTrigger");
+            Choose(form, "triModeCombo", "SoftwareTrigger");
             Click(form, "setParamBtn_Click");
             Click(form, "startGrabBtn_Click");
             WaitFor(() => false, 300);
@@ -99,7 +93,7 @@ namespace VisionKitDemos.Tests
             Assert.NotNull(Get<PictureBox>(form, "pictureBox").Image);
 
             Click(form, "stopGrabBtn_Click");
-            Choose("triModeCombo", "Off");
+            Choose(form, "triModeCombo", "Off");
             Click(form, "setParamBtn_Click");
         }
 

@@ -26,12 +26,6 @@ namespace VisionKitDemos.Tests
 
         private string Status => Get<Label>(form, "imgLabelTip").Text;
 
-        private void Choose(string combo, string entry)
-        {
-            ComboBox box = Get<ComboBox>(form, combo);
-            box.SelectedIndex = box.FindString(entry);
-        }
-
         private void ConnectCamera()
         {
             Get<ComboBox>(form, "camListBox").SelectedIndex = 2;
@@ -64,10 +58,10 @@ namespace VisionKitDemos.Tests
         {
             Click(form, "sgConnectBtn_Click");
             Assert.False(Get<GroupBox>(form, "lineTriggerGrp").Enabled);
-            Choose("camScanTypeBox", "LineScan");
+            Choose(form, "camScanTypeBox", "LineScan");
             Assert.True(Get<GroupBox>(form, "lineTriggerGrp").Enabled);
             Get<TextBox>(form, "horizontalEdit").Text = "512";
-            Choose("camColorTypeBox", "BayerRG");
+            Choose(form, "camColorTypeBox", "BayerRG");
             Assert.Empty(Boxes(() => Click(form, "sgSetParamBtn_Click")));
             Click(form, "sgGetParamBtn_Click");
             Assert.Equal("512", Get<TextBox>(form, "horizontalEdit").Text);
@@ -78,8 +72,8 @@ namespace VisionKitDemos.Tests
             Assert.Equal(System.Drawing.Imaging.PixelFormat.Format24bppRgb, Get<PictureBox>(form, "pictureBox").Image.PixelFormat);
             Click(form, "stopGrabBtn_Click");
 
-            Choose("camScanTypeBox", "AreaScan");
-            Choose("camColorTypeBox", "Mono");
+            Choose(form, "camScanTypeBox", "AreaScan");
+            Choose(form, "camColorTypeBox", "Mono");
             Get<TextBox>(form, "horizontalEdit").Text = "1024";
             Click(form, "sgSetParamBtn_Click");
         }
@@ -88,8 +82,8 @@ namespace VisionKitDemos.Tests
         public void FrameSoftwareTriggerSendsOneFrame()
         {
             Click(form, "sgConnectBtn_Click");
-            Choose("frameTriggerEnableBox", "On");
-            Choose("frameTriggerSourceBox", "Software");
+            Choose(form, "frameTriggerEnableBox", "On");
+            Choose(form, "frameTriggerSourceBox", "Software");
             Click(form, "sgSetParamBtn_Click");
             Click(form, "startGrabBtn_Click");
             WaitFor(() => false, 300);
@@ -97,7 +91,7 @@ namespace VisionKitDemos.Tests
             Click(form, "frameTriggerSoftwareBtn_Click");
             Assert.True(WaitFor(() => Status.StartsWith("接收帧:1,")));
             Click(form, "stopGrabBtn_Click");
-            Choose("frameTriggerEnableBox", "Off");
+            Choose(form, "frameTriggerEnableBox", "Off");
             Click(form, "sgSetParamBtn_Click");
         }
 
@@ -111,7 +105,7 @@ namespace VisionKitDemos.Tests
             Assert.Equal("10", Get<TextBox>(form, "frameRateEdit").Text);
 
             Get<TextBox>(form, "acqFrameCntText").Text = "3";
-            Choose("triModeCombo", "SoftwareTrigger");
+            Choose(form, "triModeCombo", "SoftwareTrigger");
             Assert.Empty(Boxes(() => Click(form, "camSetParamBtn_Click")));
             Assert.Equal("3", Get<TextBox>(form, "acqFrameCntText").Text);
 
@@ -124,7 +118,7 @@ namespace VisionKitDemos.Tests
             Assert.True(WaitFor(() => Status.StartsWith("接收帧:4,")));
             Click(form, "stopGrabBtn_Click");
 
-            Choose("triModeCombo", "Off");
+            Choose(form, "triModeCombo", "Off");
             Get<TextBox>(form, "acqFrameCntText").Text = "5";
             Click(form, "camSetParamBtn_Click");
             Click(form, "camDisconnectBtn_Click");

@@ -24,6 +24,12 @@ namespace VisionKitDemos.Tests
 
         public static void Click(object form, string handler) => Call(form, handler, null, EventArgs.Empty);
 
+        public static void Choose(object form, string combo, string entry)
+        {
+            ComboBox box = Get<ComboBox>(form, combo);
+            box.SelectedIndex = box.FindString(entry);
+        }
+
         /// <summary>
         /// Pumps the message loop until the condition holds or the time is up.
         /// </summary>

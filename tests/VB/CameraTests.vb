@@ -3,6 +3,16 @@ Imports VisionKitApiVB.VisionKitApi
 Imports Xunit
 
 Public Class CameraTests
+    ' A callback that records the context of each frame and releases it.
+    Private Shared Function Recorder(contexts As List(Of Integer)) As ImageCallBack
+        Return Sub(image, context)
+                   SyncLock contexts
+                       contexts.Add(context.ToInt32())
+                   End SyncLock
+                   image.VkCpImageRelease()
+               End Sub
+    End Function
+
     <Fact>
     Public Sub ConnectAndDisconnectMapOnlyZeroToTrue()
         Dim cam As Camera = Open(connect:=False)
@@ -20,18 +30,8 @@ Public Class CameraTests
         Dim first As Camera = Open("GigE camera 0")
         Dim second As Camera = Open("GigE camera 1")
         Dim firstFrames As New List(Of Integer), secondFrames As New List(Of Integer)
-        Dim onFirst As ImageCallBack = Sub(image, context)
-                                           SyncLock firstFrames
-                                               firstFrames.Add(context.ToInt32())
-                                           End SyncLock
-                                           image.VkCpImageRelease()
-                                       End Sub
-        Dim onSecond As ImageCallBack = Sub(image, context)
-                                            SyncLock secondFrames
-                                                secondFrames.Add(context.ToInt32())
-                                            End SyncLock
-                                            image.VkCpImageRelease()
-                                        End Sub
+        Dim onFirst As ImageCallBack = Recorder(firstFrames)
+        Dim onSecond As ImageCallBack = Recorder(secondFrames)
         Assert.Equal(0, first.VkCpStartGrab(0, 1000, onFirst, New IntPtr(1)))
         Assert.Equal(0, second.VkCpStartGrab(0, 1000, onSecond, New IntPtr(2)))
         Assert.True(first.VkCpIsGrabbing())
