@@ -85,7 +85,7 @@ typedef struct Feature {
 } Feature;
 
 typedef struct {
-    int running, active, registered, pending;
+    int running, active, pending;
     ImageCb cb;
     void *ctx;
     pthread_t tid;
@@ -364,7 +364,6 @@ static void copy_name(char *dst, size_t cap, const char *src)
     strncpy(dst, src, cap - 1);
     dst[cap - 1] = 0;
 }
-static uint32_t execute(Feature *f);
 
 /* ---- images ---- */
 static Img *img_new(const IMAGEINFO *info, int len)
@@ -460,6 +459,14 @@ static Img *make_frame(Device *d, uint32_t channel, uint64_t blockId)
 }
 
 /* ---- streams ---- */
+/* Takes the oldest frame of a stream's manual-mode queue (g_lock held, queue not empty). */
+static uint32_t queue_pop(Stream *s)
+{
+    uint32_t h = s->q[s->qhead];
+    s->qhead = (s->qhead + 1) % MAXQ;
+    s->qcount--;
+    return h;
+}
 static int triggered(Device *d)
 {
     if (d->kind == D_CARD)
@@ -522,9 +529,7 @@ static void *stream_main(void *p)
         int manual = d->grab_mode == 1;
         if (manual) {
             if (s->qcount == s->qcap) {
-                img_free(s->q[s->qhead]);
-                s->qhead = (s->qhead + 1) % MAXQ;
-                s->qcount--;
+                img_free(queue_pop(s));
                 d->st_lost++;
             }
             s->q[(s->qhead + s->qcount++) % MAXQ] = h;
@@ -696,7 +701,6 @@ int VkConnectCamera(void *cam, DisconnCb cb, void *ctx)
         d->dctx = ctx;
         d->sent_since_connect = 0;
         d->grab_mode = 0;
-        for (int c = 0; c < NCH; c++) d->s[c].registered = 0;
     }
     pthread_mutex_unlock(&g_lock);
     return (int)r;
@@ -711,7 +715,7 @@ int VkIsConnected(void *cam)
 }
 static void release_queue(Stream *s)
 {
-    while (s->qcount) { img_free(s->q[s->qhead]); s->qhead = (s->qhead + 1) % MAXQ; s->qcount--; }
+    while (s->qcount) img_free(queue_pop(s));
 }
 static uint32_t disconnect(Device *d)
 {
@@ -736,15 +740,15 @@ static uint32_t check_cam(void *cam, Device **out)
     *out = dev_of(cam, K_CAMERA);
     return !*out ? ERROR_INVALIED_HANDLE : !(*out)->connected ? ERR_CAMERA_NOT_CONNECTED : OK;
 }
-static uint32_t settle(void *cam)
+static uint32_t check_connected(void *cam)
 {
     Device *d;
     return check_cam(cam, &d);
 }
 int VkSetMaxBaudrateDownXmlSupport(void *cam, uint32_t v) { (void)v; LOCKED(dev_of(cam, K_CAMERA) ? OK : ERROR_INVALIED_HANDLE); }
-int VkUnfullyFrameIsUse(void *cam, uint32_t v) { (void)v; LOCKED(settle(cam)); }
-int VkSupportVariableFrame(void *cam, uint32_t v) { (void)v; LOCKED(settle(cam)); }
-int VkMemoryPoolInit(void *cam, uint32_t count, uint32_t type) { (void)type; LOCKED(count ? settle(cam) : ERROR_INVALIED_PARA); }
+int VkUnfullyFrameIsUse(void *cam, uint32_t v) { (void)v; LOCKED(check_connected(cam)); }
+int VkSupportVariableFrame(void *cam, uint32_t v) { (void)v; LOCKED(check_connected(cam)); }
+int VkMemoryPoolInit(void *cam, uint32_t count, uint32_t type) { (void)type; LOCKED(count ? check_connected(cam) : ERROR_INVALIED_PARA); }
 int VkSetGrabMode(void *cam, uint32_t mode)
 {
     pthread_mutex_lock(&g_lock);
@@ -761,7 +765,7 @@ int VkRegisterCallBack(void *cam, uint32_t ch, ImageCb cb)
     Device *d;
     uint32_t r = check_cam(cam, &d);
     if (!r && ch >= NCH) r = ERROR_INVALIED_PARA;
-    if (!r) { d->s[ch].cb = cb; d->s[ch].registered = 1; }
+    if (!r) d->s[ch].cb = cb;
     pthread_mutex_unlock(&g_lock);
     return (int)r;
 }
@@ -826,7 +830,7 @@ int VkSetQueueLength(void *cam, uint32_t ch, uint32_t len)
     if (!r && (ch >= NCH || len == 0 || len > MAXQ)) r = ERROR_INVALIED_PARA;
     if (!r) {
         Stream *s = &d->s[ch];
-        while (s->qcount > (int)len) { img_free(s->q[s->qhead]); s->qhead = (s->qhead + 1) % MAXQ; s->qcount--; }
+        while (s->qcount > (int)len) img_free(queue_pop(s));
         s->qcap = (int)len;
     }
     pthread_mutex_unlock(&g_lock);
@@ -858,7 +862,7 @@ int VkGetOneFrame(void *cam, uint32_t ch, uint32_t timeout, uint32_t *image)
         while (s->qcount == 0 && d->connected)
             if (pthread_cond_timedwait(&g_queue_cond, &g_lock, &end) == ETIMEDOUT) break;
         if (s->qcount == 0) r = ERR_TIME_OUT;
-        else { *image = s->q[s->qhead]; s->qhead = (s->qhead + 1) % MAXQ; s->qcount--; }
+        else *image = queue_pop(s);
     }
     pthread_mutex_unlock(&g_lock);
     return (int)r;
