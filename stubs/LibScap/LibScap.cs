@@ -125,15 +125,17 @@ public static class LibScap
 
     public static void scap_done()
     {
+        List<object> targets;
         lock (sync)
+            targets = new List<object>(handles.Values);
+        // stopped outside the lock, since a capture thread may be waiting for it
+        foreach (object target in targets)
         {
-            foreach (object target in new List<object>(handles.Values))
-            {
-                if (target is Camera camera)
-                    StopCapture(camera);
-            }
-            handles.Clear();
+            if (target is Camera camera)
+                StopCapture(camera);
         }
+        lock (sync)
+            handles.Clear();
     }
 
     public static IntPtr scap_create_card(uint index)
