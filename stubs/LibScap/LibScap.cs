@@ -223,7 +223,11 @@ public static class LibScap
         if (camera != null)
             StopCapture(camera);
         lock (sync)
+        {
+            if (camera != null)
+                FreeBuffers(camera);
             handles.Remove(h_cap);
+        }
     }
 
     /// <summary>
@@ -483,10 +487,14 @@ public static class LibScap
                 while (camera.Memory.Count <= slot)
                     camera.Memory.Add(IntPtr.Zero);
                 memory = camera.Memory[slot] = camera.Memory[slot] == IntPtr.Zero ? Marshal.AllocHGlobal((IntPtr)size) : Marshal.ReAllocHGlobal(camera.Memory[slot], (IntPtr)size);
-                byte[] pixels = new byte[size];
-                for (long i = 0; i < pixels.LongLength; i++)
-                    pixels[i] = (byte)(i % (width * (bgr ? 3 : 1)) / (bgr ? 3 : 1) + i / (width * (bgr ? 3 : 1)) + (long)camera.FrameId * 8);
-                Marshal.Copy(pixels, 0, memory, pixels.Length);
+                int channels = bgr ? 3 : 1;
+                byte[] row = new byte[width * channels];
+                for (long y = 0; y < height; y++)
+                {
+                    for (int i = 0; i < row.Length; i++)
+                        row[i] = (byte)(i / channels + y + (long)camera.FrameId * 8);
+                    Marshal.Copy(row, 0, memory + (int)(y * row.Length), row.Length);
+                }
                 bufferHandle = new IntPtr(memory.ToInt64() ^ 0x5a5a);
                 camera.Buffers[bufferHandle] = new cxp_buf_info
                 {
