@@ -77,20 +77,6 @@ namespace BasicDemo
         #region 事件处理
         private void Form1_FormClosing(object sender, FormClosingEventArgs e)
         {
-            // 释放非托管资源
-            if (_connectContextPtr != IntPtr.Zero)
-            {
-                // Context blocks are freed on close whether or not a callback still holds them.
-                Marshal.FreeHGlobal(_connectContextPtr);
-                _connectContextPtr = IntPtr.Zero;
-            }
-
-            if (_grabContextPtr != IntPtr.Zero)
-            {
-                Marshal.FreeHGlobal(_grabContextPtr);
-                _grabContextPtr = IntPtr.Zero;
-            }
-
             // 先断开链接再释放相机资源
             foreach (var camera in _deviceDic.Values)
             {
@@ -102,6 +88,21 @@ namespace BasicDemo
                 camera.VkCpCameraRelease();
             }
             _deviceDic.Clear();
+
+            // 释放非托管资源
+            if (_connectContextPtr != IntPtr.Zero)
+            {
+                // Context blocks are freed only after every camera has stopped, so no callback
+                // still holds them.
+                Marshal.FreeHGlobal(_connectContextPtr);
+                _connectContextPtr = IntPtr.Zero;
+            }
+
+            if (_grabContextPtr != IntPtr.Zero)
+            {
+                Marshal.FreeHGlobal(_grabContextPtr);
+                _grabContextPtr = IntPtr.Zero;
+            }
 
             if (m_saveImageBuf != IntPtr.Zero)
             {
@@ -122,6 +123,11 @@ namespace BasicDemo
             GC.Collect();
 
             // 释放已有资源
+            if (_currentCamera != null && _currentCamera.VkCpIsConnected())
+            {
+                // Disconnecting through the button also frees the connect and grab context blocks.
+                disconnectBtn_Click(null, EventArgs.Empty);
+            }
             foreach (var camera in _deviceDic.Values)
             {
                 // Cameras from the previous enumeration are disconnected before release, matching
@@ -143,6 +149,8 @@ namespace BasicDemo
 
             // 清空旧的设备列表
             _deviceDic.Clear();
+            // The released camera is no longer current; the new list's first entry becomes it.
+            _currentCamera = null;
 
             enumBtn.Enabled = false;
 
@@ -188,6 +196,10 @@ namespace BasicDemo
                     this.Invoke((Action)(() =>
                     {
                         ShowErrorMsg($"枚举失败: {ex.Message}", -1);
+                        // The placeholder goes and the button comes back, so the user can enumerate again.
+                        devListBox.Items.Clear();
+                        devListBox.ResetText();
+                        enumBtn.Enabled = true;
                     }));
                 }
             });
@@ -243,23 +255,27 @@ namespace BasicDemo
             // 分配非托管内存并复制结构体
             var connectContextPtr = Marshal.AllocHGlobal(Marshal.SizeOf(connectContext));
             Marshal.StructureToPtr(connectContext, connectContextPtr, false);
-            // Stored so disconnectBtn_Click, the disconnect callback or Form1_FormClosing can free
-            // it; if a later step fails, it stays here until one of them runs.
-            _connectContextPtr = connectContextPtr;
 
             // 1. Connect the camera
             var ret = _currentCamera.VkCpConnectCamera(_disconnectCallbackDelegate, connectContextPtr);
             if (0 != ret)
             {
+                // Nothing holds the block after a failed connect.
+                Marshal.FreeHGlobal(connectContextPtr);
                 ShowErrorMsg("相机打开失败", ret);
                 return;
             }
+            // Stored so disconnectBtn_Click, the disconnect callback or Form1_FormClosing can free
+            // it; if a later step fails, the camera stays connected and the UI lets the user
+            // disconnect.
+            _connectContextPtr = connectContextPtr;
 
             // 2. Support variable frame length
             ret = _currentCamera.VkCpSupportVariableFrame(1);
             if (0 != ret)
             {
                 ShowErrorMsg("可变帧长设置失败", ret);
+                UpdateUI();
                 return;
             }
 
@@ -268,6 +284,7 @@ namespace BasicDemo
             if (0 != ret)
             {
                 ShowErrorMsg("采集模式设置失败", ret);
+                UpdateUI();
                 return;
             }
             
@@ -276,6 +293,7 @@ namespace BasicDemo
             if (0 != ret)
             {
                 ShowErrorMsg("图像采集回调注册失败", ret);
+                UpdateUI();
                 return;
             }
 
@@ -348,17 +366,19 @@ namespace BasicDemo
             var grabContext = new tmpContext { camera = _currentCamera, form = this.Handle };
             var grabContextPtr = Marshal.AllocHGlobal(Marshal.SizeOf(grabContext));
             Marshal.StructureToPtr(grabContext, grabContextPtr, false);
-            _grabContextPtr = grabContextPtr;
 
             // 启动采集
             var ret = _currentCamera.VkCpStartGrab(0, 1000, grabContextPtr);
             if (0 != ret)
             {
-                // On failure the block is freed at once and the field cleared, so stop and
-                // disconnect do not free it again.
+                // On failure the block is freed at once and not stored, so the block of a grab
+                // already running stays in the field for stop and disconnect to free.
                 Marshal.FreeHGlobal(grabContextPtr);
-                _grabContextPtr = IntPtr.Zero;
                 ShowErrorMsg("开始图像采集失败", ret);
+            }
+            else
+            {
+                _grabContextPtr = grabContextPtr;
             }
 
             // Update UI
@@ -541,7 +561,7 @@ namespace BasicDemo
                     var enumRet = _currentCamera.VkCpGetFeatureEnum("PixelFormat", ref szValue[0]);
                     if (0 == enumRet)
                     {
-                        pixelFormatCombo.Text = System.Text.Encoding.Default.GetString(szValue, 0, szValue.Length);
+                        pixelFormatCombo.Text = System.Text.Encoding.Default.GetString(szValue, 0, szValue.Length).TrimEnd('\0');
                     }
                     else
                     {
@@ -569,11 +589,9 @@ namespace BasicDemo
                 // Set exposure time
                 if (exposureText.Text != string.Empty)
                 {
-                    // The text must be a non-negative integer; Convert.ToUInt64 throws otherwise,
-                    // and the settings after it are not sent.
-                    var nValue = Convert.ToUInt64(exposureText.Text);
-
-                    var ret = _currentCamera.VkCpSetFeatureInt("ExposureTime", nValue);
+                    // The text must be a non-negative integer; anything else is reported like a
+                    // refused value, and the settings after it are still sent.
+                    var ret = UInt64.TryParse(exposureText.Text, out var nValue) ? _currentCamera.VkCpSetFeatureInt("ExposureTime", nValue) : -1;
                     if (0 != ret)
                     {
                         ShowErrorMsg("设置曝光时间失败", ret);
@@ -583,9 +601,7 @@ namespace BasicDemo
                 // Set gain
                 if (gainText.Text != string.Empty)
                 {
-                    var nValue = Convert.ToUInt64(gainText.Text);
-
-                    var ret = _currentCamera.VkCpSetFeatureInt("Gain", nValue);
+                    var ret = UInt64.TryParse(gainText.Text, out var nValue) ? _currentCamera.VkCpSetFeatureInt("Gain", nValue) : -1;
                     if (0 != ret)
                     {
                         ShowErrorMsg("设置图像增益失败", ret);
@@ -595,9 +611,7 @@ namespace BasicDemo
                 // Set frame rate
                 if (frameRateText.Text != string.Empty)
                 {
-                    var nValue = Convert.ToUInt64(frameRateText.Text);
-
-                    var ret = _currentCamera.VkCpSetFeatureInt("AcquisitionFrameRate", nValue);
+                    var ret = UInt64.TryParse(frameRateText.Text, out var nValue) ? _currentCamera.VkCpSetFeatureInt("AcquisitionFrameRate", nValue) : -1;
                     if (0 != ret)
                     {
                         ShowErrorMsg("设置采集帧频失败", ret);
@@ -619,9 +633,9 @@ namespace BasicDemo
                         // Check if node is enumeration type
                         if (Info.type == Feature_Type.IEnumeration)
                         {
-                            // Needs an item chosen from the list; typed text alone leaves
-                            // SelectedItem null.
-                            var szValue = pixelFormatCombo.SelectedItem.ToString();
+                            // The shown text is sent, whether chosen from the list or read back
+                            // from the camera; the camera refuses a name it does not know.
+                            var szValue = pixelFormatCombo.Text;
 
                             ret = _currentCamera.VkCpSetFeatureEnum(strName, szValue);
                             if (0 != ret)
@@ -851,6 +865,7 @@ namespace BasicDemo
                     camera.VkCpCameraRelease();
                 }
                 _deviceDic.Clear();
+                _currentCamera = null;
 
                 // Empty the parameter text boxes
                 exposureText.Clear();
@@ -976,6 +991,7 @@ namespace BasicDemo
                 // Image_w1920_h1080.png.
                 ret = VkImageIO.VkImageNative.VkWriteImage(ref meta, ref param, saveDialog.FileName);
             }
+            saveDialog.Dispose();
 
             // 释放保存标志
             m_isSaving = false;

@@ -79,12 +79,23 @@ namespace CB2000_1280GE
         }
 
         /// <summary>
-        /// Order: free both callback contexts, disconnect and release every enumerated camera
-        /// (release happens even when not connected), free the image buffer, then unsubscribe from
-        /// imageProcessor.
+        /// Order: disconnect and release every enumerated camera (release happens even when not
+        /// connected), free both callback contexts once no camera can call back, free the image
+        /// buffer, then unsubscribe from imageProcessor.
         /// </summary>
         private void Form1_FormClosing(object sender, FormClosingEventArgs e)
         {
+            //释放相机句柄
+            foreach (var device in _deviceDic.Values)
+            {
+                if (device.VkCpIsConnected())
+                {
+                    device.VkCpDisconnectCamera();
+                }
+                device.VkCpCameraRelease();
+            }
+            _deviceDic.Clear();
+
             //释放掉开辟的空间
             if (_connectContextPtr != IntPtr.Zero)
             {
@@ -97,17 +108,6 @@ namespace CB2000_1280GE
                 Marshal.FreeHGlobal(_grabContextPtr);
                 _grabContextPtr = IntPtr.Zero;
             }
-
-            //释放相机句柄
-            foreach (var device in _deviceDic.Values)
-            {
-                if (device.VkCpIsConnected())
-                {
-                    device.VkCpDisconnectCamera();
-                }
-                device.VkCpCameraRelease();
-            }
-            _deviceDic.Clear();
 
             //释放空间
             if (m_saveImageBuf != IntPtr.Zero)
@@ -132,6 +132,11 @@ namespace CB2000_1280GE
             devListBox.ResetText();
 
             //清除之前保存的相机句柄
+            if (_currentCamera != null && _currentCamera.VkCpIsConnected())
+            {
+                // Disconnecting through the button also frees the connect and grab context blocks.
+                disconnectBtn_Click(null, EventArgs.Empty);
+            }
             foreach (var device in _deviceDic.Values)
             {
                 if (device.VkCpIsConnected())
@@ -141,6 +146,8 @@ namespace CB2000_1280GE
                 device.VkCpCameraRelease();
             }
             _deviceDic.Clear();
+            // The released camera is no longer current; the first camera found becomes it.
+            _currentCamera = null;
 
             //重新枚举连接的相机
             int iCameraCounts = _cardMgr.VkCpEnumCameraByType(8);
@@ -203,16 +210,18 @@ namespace CB2000_1280GE
             int size = Marshal.SizeOf(tmpStruct);
             IntPtr context = Marshal.AllocHGlobal(size);
             Marshal.StructureToPtr(tmpStruct, context, false);
-            // Kept so disconnecting, the disconnect callback or closing the form can free it.
-            _connectContextPtr = context;
 
             //将tmpStruct传入回调函数
             int iRet = _currentCamera.VkCpConnectCamera(_disconnectCallbackDelegate, context);
             if (iRet != 0)
             {
+                // Nothing holds the block after a failed connect.
+                Marshal.FreeHGlobal(context);
                 ShowErrorMsg("相机打开失败", iRet);
                 return;
             }
+            // Kept so disconnecting, the disconnect callback or closing the form can free it.
+            _connectContextPtr = context;
 
             //设置CHUNK采集模式
             iRet = _currentCamera.VkCpSetGrabMode(GRAB_MODE.GRAB_MODE_CALLBACK);
@@ -456,7 +465,7 @@ namespace CB2000_1280GE
                 setEnumFeature(_currentCamera, "FlipMode", flipModeCombo, "设置Flip Mode失败");
 
                 //设置了硬触发才需要设置触发源
-                string trModeStr = triModeCombo.SelectedItem.ToString().TrimEnd('\0');
+                string trModeStr = triModeCombo.SelectedItem?.ToString().TrimEnd('\0');
                 if ("HardwareTrigger" == trModeStr)
                 {
                     setEnumFeature(_currentCamera, "TriggerSource", triSourceCombo, "设置Trigger Source失败");
@@ -649,6 +658,7 @@ namespace CB2000_1280GE
                     device.VkCpCameraRelease();
                 }
                 _deviceDic.Clear();
+                _currentCamera = null;
 
                 //设置按键使能
                 UpdateUI();
@@ -733,11 +743,12 @@ namespace CB2000_1280GE
 
                 //获取参数的值
                 byte[] EnumStrValue = new byte[128];
-                // The current value comes back in a NUL-padded 128-byte buffer.
+                // The current value comes back in a NUL-padded 128-byte buffer; the padding is
+                // trimmed so the text matches its entry in the list.
                 iRet = dev.VkCpGetFeatureEnum(feature, ref EnumStrValue[0]);
                 if (iRet == 0)
                 {
-                    box.Text = Encoding.Default.GetString(EnumStrValue);
+                    box.Text = Encoding.Default.GetString(EnumStrValue).TrimEnd('\0');
                 }
                 else
                 {
@@ -833,7 +844,7 @@ namespace CB2000_1280GE
                     if (infoForRead.type == Feature_Type.IEnumeration)
                     {
                         //设置参数值
-                        iRet = dev.VkCpSetFeatureEnum(feature, box.SelectedItem.ToString());
+                        iRet = dev.VkCpSetFeatureEnum(feature, box.Text);
                         if (iRet != 0)
                         {
                             ShowErrorMsg(errorMsg, iRet);
@@ -863,10 +874,10 @@ namespace CB2000_1280GE
             //获取用户的选择值
             if (box.Text != string.Empty)
             {
-                // The text must parse as an unsigned 64-bit integer. Convert.ToUInt64 throws on
-                // anything else, including negative numbers.
-                UInt64 value = Convert.ToUInt64(box.Text);
-                int iRet = dev.VkCpSetFeatureInt(feature, value);
+                // The text must parse as an unsigned 64-bit integer; anything else, including a
+                // negative number, is reported like a refused value.
+                UInt64 value;
+                int iRet = UInt64.TryParse(box.Text, out value) ? dev.VkCpSetFeatureInt(feature, value) : -1;
                 if (iRet != 0)
                 {
                     ShowErrorMsg(errorMsg, iRet);
@@ -885,8 +896,8 @@ namespace CB2000_1280GE
             //获取用户的选择值
             if (box.Text != string.Empty)
             {
-                double value = Convert.ToDouble(box.Text);
-                int iRet = dev.VkCpSetFeatureDouble(feature, value);
+                double value;
+                int iRet = double.TryParse(box.Text, out value) ? dev.VkCpSetFeatureDouble(feature, value) : -1;
                 if (iRet != 0)
                 {
                     ShowErrorMsg(errorMsg, iRet);

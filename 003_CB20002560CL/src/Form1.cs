@@ -44,8 +44,10 @@ namespace CB2000_2560CL
         /// </summary>
         public bool m_isSaving = false;
 
-        // 连接设备时回调上下文
+        // 连接设备时回调上下文 (采集卡)
         private IntPtr _connectContextPtr = IntPtr.Zero;
+        // 连接相机时回调上下文
+        private IntPtr _camConnectContextPtr = IntPtr.Zero;
         // 采集图像时回调上下文
         private IntPtr _grabContextPtr = IntPtr.Zero;
 
@@ -100,19 +102,6 @@ namespace CB2000_2560CL
 
         private void Form1_FormClosing(object sender, FormClosingEventArgs e)
         {
-            // 释放窗口上下文
-            if (_connectContextPtr != IntPtr.Zero)
-            {
-                Marshal.FreeHGlobal(_connectContextPtr);
-                _connectContextPtr = IntPtr.Zero;
-            }
-
-            if (_grabContextPtr != IntPtr.Zero)
-            {
-                Marshal.FreeHGlobal(_grabContextPtr);
-                _grabContextPtr = IntPtr.Zero;
-            }
-
             // Every enumerated device, card or camera, is disconnected if connected, then
             // released.
             foreach (var item in _deviceDic.Values)
@@ -124,6 +113,25 @@ namespace CB2000_2560CL
                 item.VkCpCameraRelease();
             }
             _deviceDic.Clear();
+
+            // 释放窗口上下文, once no device can call back
+            if (_connectContextPtr != IntPtr.Zero)
+            {
+                Marshal.FreeHGlobal(_connectContextPtr);
+                _connectContextPtr = IntPtr.Zero;
+            }
+
+            if (_camConnectContextPtr != IntPtr.Zero)
+            {
+                Marshal.FreeHGlobal(_camConnectContextPtr);
+                _camConnectContextPtr = IntPtr.Zero;
+            }
+
+            if (_grabContextPtr != IntPtr.Zero)
+            {
+                Marshal.FreeHGlobal(_grabContextPtr);
+                _grabContextPtr = IntPtr.Zero;
+            }
 
             //释放图像
             if (m_saveImageBuf != IntPtr.Zero)
@@ -153,6 +161,15 @@ namespace CB2000_2560CL
             camListBox.ResetText();
 
             // 释放之前的所有设备
+            // Disconnecting through the buttons also frees the connect and grab context blocks.
+            if (_currentSGCard != null && _currentSGCard.VkCpIsConnected())
+            {
+                sgDisconnectBtn_Click(null, EventArgs.Empty);
+            }
+            if (_currentCamera != null && _currentCamera.VkCpIsConnected())
+            {
+                camDisconnectBtn_Click(null, EventArgs.Empty);
+            }
             foreach (var item in _deviceDic.Values)
             {
                 if (item.VkCpIsConnected())
@@ -162,6 +179,8 @@ namespace CB2000_2560CL
                 item.VkCpCameraRelease();
             }
             _deviceDic.Clear();
+            _currentSGCard = null;
+            _currentCamera = null;
 
             // 查找采集卡及其相机
             var CAM_TYPE_COUNT = _cardMgr.VkCpEnumCameraByType((int)VisionKitApi.CAMERA_TYPE.CAMERA_TYPE_COUNT);
@@ -223,22 +242,25 @@ namespace CB2000_2560CL
             IntPtr pContext = Marshal.AllocHGlobal(Marshal.SizeOf(context));
             Marshal.StructureToPtr(context, pContext, false);
 
-            // Only one connect context is tracked, for whichever device connected last. Both
-            // disconnect handlers and FormClosing free it through this field.
-            _connectContextPtr = pContext;
-
             var reslut = _currentSGCard.VkCpConnectCamera(_sgDisconnectCallbackDelegate, pContext);
             if (reslut != 0)
             {
+                // Nothing holds the block after a failed connect.
+                Marshal.FreeHGlobal(pContext);
                 ShowErrorMsg("采集卡打开失败", reslut);
                 return;
             }
+
+            // The card's connect context; the camera's has a field of its own. The disconnect
+            // handlers and FormClosing free it through this field.
+            _connectContextPtr = pContext;
 
             // 可变帧长
             reslut = _currentSGCard.VkCpSupportVariableFrame(1);
             if (reslut != 0)
             {
                 ShowErrorMsg("可变帧长设置失败", reslut);
+                UpdateUI();
                 return;
             }
 
@@ -247,6 +269,7 @@ namespace CB2000_2560CL
             if (reslut != 0)
             {
                 ShowErrorMsg("采集模式设置失败", reslut);
+                UpdateUI();
                 return;
             }
 
@@ -255,6 +278,7 @@ namespace CB2000_2560CL
             if (reslut != 0)
             {
                 ShowErrorMsg("初始化图像内存池失败", reslut);
+                UpdateUI();
                 return;
             }
 
@@ -263,6 +287,7 @@ namespace CB2000_2560CL
             if (reslut != 0)
             {
                 ShowErrorMsg("图像采集回调注册失败", reslut);
+                UpdateUI();
                 return;
             }
 
@@ -503,7 +528,7 @@ namespace CB2000_2560CL
                 }
 
                 // Line-trigger features are written only for scan types other than AreaScan.
-                if (camScanTypeBox.SelectedItem.ToString().TrimEnd('\0') != "AreaScan")
+                if (camScanTypeBox.SelectedItem?.ToString().TrimEnd('\0') != "AreaScan")
                 {
                     setEnumFeature(_currentSGCard, "LineTriggerSource", lineTriggerSourceBox, "设置Line Trigger Source失败");
                     setEnumFeature(_currentSGCard, "LineTriggerEnable", lineTriggerEnableBox, "设置Line Trigger Enable失败");
@@ -586,14 +611,15 @@ namespace CB2000_2560CL
             IntPtr pContext = Marshal.AllocHGlobal(Marshal.SizeOf(context));
             Marshal.StructureToPtr(context, pContext, false);
 
-            _connectContextPtr = pContext;
-
             var reslut = _currentCamera.VkCpConnectCamera(_camDisconnectCallbackDelegate, pContext);
             if (reslut != 0)
             {
+                Marshal.FreeHGlobal(pContext);
                 ShowErrorMsg("相机打开失败", reslut);
                 return;
             }
+
+            _camConnectContextPtr = pContext;
 
             UpdateUI();
 
@@ -612,10 +638,10 @@ namespace CB2000_2560CL
             }
 
             // 清除上下文
-            if (_connectContextPtr != IntPtr.Zero)
+            if (_camConnectContextPtr != IntPtr.Zero)
             {
-                Marshal.FreeHGlobal(_connectContextPtr);
-                _connectContextPtr = IntPtr.Zero;
+                Marshal.FreeHGlobal(_camConnectContextPtr);
+                _camConnectContextPtr = IntPtr.Zero;
             }
 
             UpdateUI();
@@ -681,7 +707,7 @@ namespace CB2000_2560CL
                 setEnumFeature(_currentCamera, "PixelFormat", pixelFormatCombo, "设置PixelFormat失败");
                 // TriggerSource is written only in HardwareTrigger mode, the same rule
                 // UpdateTriggerSourceEnable uses for the combo.
-                if (triModeCombo.SelectedItem.ToString().TrimEnd('\0') == "HardwareTrigger")
+                if (triModeCombo.SelectedItem?.ToString().TrimEnd('\0') == "HardwareTrigger")
                 {
                     setEnumFeature(_currentCamera, "TriggerSource", triSourceCombo, "设置Trigger Source失败");
                 }
@@ -928,17 +954,6 @@ namespace CB2000_2560CL
             // 更新UI
             form.BeginInvoke(new Action(() =>
             {
-                // 释放上下文
-                Marshal.FreeHGlobal(context);
-                // The context freed just above is the one tracked in _connectContextPtr, so the
-                // field is cleared to stop a second free.
-                form._connectContextPtr = IntPtr.Zero;
-                if (form._grabContextPtr != IntPtr.Zero)
-                {
-                    Marshal.FreeHGlobal(form._grabContextPtr);
-                    form._grabContextPtr = IntPtr.Zero;
-                }
-
                 ShowErrorMsg("相机连接断开", -1);
 
                 // 清空相机和采集卡列表
@@ -957,6 +972,24 @@ namespace CB2000_2560CL
                     item.VkCpCameraRelease();
                 }
                 _deviceDic.Clear();
+                _currentSGCard = null;
+                _currentCamera = null;
+
+                // 释放上下文, only now that every device has stopped. context is the block of the
+                // device that dropped; the other device was disconnected above, so its block goes
+                // too, and both fields are cleared to stop a second free.
+                Marshal.FreeHGlobal(context);
+                if (form._connectContextPtr != context && form._connectContextPtr != IntPtr.Zero)
+                    Marshal.FreeHGlobal(form._connectContextPtr);
+                if (form._camConnectContextPtr != context && form._camConnectContextPtr != IntPtr.Zero)
+                    Marshal.FreeHGlobal(form._camConnectContextPtr);
+                form._connectContextPtr = IntPtr.Zero;
+                form._camConnectContextPtr = IntPtr.Zero;
+                if (form._grabContextPtr != IntPtr.Zero)
+                {
+                    Marshal.FreeHGlobal(form._grabContextPtr);
+                    form._grabContextPtr = IntPtr.Zero;
+                }
 
                 UpdateUI();
             }));
@@ -1017,7 +1050,7 @@ namespace CB2000_2560CL
             int result = 0;
             string[] vArray = new string[num];
 
-            if (dev.VkCpGetCameraFeatureEnumArray(feature, vArray, ref num) == 0)
+            if ((result = dev.VkCpGetCameraFeatureEnumArray(feature, vArray, ref num)) == 0)
             {
                 for (uint i = 0; i < num; i++)
                 {
@@ -1029,9 +1062,9 @@ namespace CB2000_2560CL
                 result = dev.VkCpGetFeatureEnum(feature, ref str[0]);
                 if (result == 0)
                 {
-                    // The whole 128-byte buffer is decoded, so trailing NULs stay in the text.
-                    // Comparisons elsewhere trim them with TrimEnd('\0').
-                    box.Text = System.Text.Encoding.Default.GetString(str, 0, str.Length);
+                    // The whole 128-byte buffer is decoded and its trailing NULs trimmed, so the
+                    // text matches its entry in the list.
+                    box.Text = System.Text.Encoding.Default.GetString(str, 0, str.Length).TrimEnd('\0');
                 }
                 else
                 {
@@ -1107,8 +1140,9 @@ namespace CB2000_2560CL
                 {
                     if (featureInfo.type == VisionKitApi.Feature_Type.IEnumeration)
                     {
-                        // The selected item is written, not the typed text.
-                        result = dev.VkCpSetFeatureEnum(feature, box.SelectedItem.ToString());
+                        // The shown text is written, whether chosen from the list or read back; the
+                        // device refuses a name it does not know.
+                        result = dev.VkCpSetFeatureEnum(feature, box.Text);
                         if (result != 0)
                         {
                             ShowErrorMsg(errorMsg, result);
@@ -1130,10 +1164,10 @@ namespace CB2000_2560CL
         {
             if (box.Text != string.Empty)
             {
-                // Convert.ToUInt64 throws FormatException for text such as "12.5" and
-                // OverflowException for "-5".
-                ulong value = Convert.ToUInt64(box.Text);
-                int result = dev.VkCpSetFeatureInt(feature, value);
+                // Text such as "12.5" or "-5" is no unsigned integer and is reported like a
+                // refused value.
+                ulong value;
+                int result = ulong.TryParse(box.Text, out value) ? dev.VkCpSetFeatureInt(feature, value) : -1;
                 if (result != 0)
                 {
                     ShowErrorMsg(errorMsg, result);
@@ -1147,8 +1181,8 @@ namespace CB2000_2560CL
             {
                 // Parsed with the current culture, so "1.5" and "1,5" are read differently by
                 // locale.
-                double value = Convert.ToDouble(box.Text);
-                int result = dev.VkCpSetFeatureDouble(feature, value);
+                double value;
+                int result = double.TryParse(box.Text, out value) ? dev.VkCpSetFeatureDouble(feature, value) : -1;
                 if (result != 0)
                 {
                     ShowErrorMsg(errorMsg, result);
@@ -1259,6 +1293,7 @@ namespace CB2000_2560CL
             {
                 retValue = VkWriteImage(ref pstImage, ref mImageSaveParam, saveDlg.FileName);
             }
+            saveDlg.Dispose();
             m_isSaving = false;
             return retValue;
         }

@@ -128,13 +128,13 @@ namespace CxpCapDemo
         /// </summary>
         public void ClearQueue()
         {
-            lock (this)
-            {
-                // Only the indices are reset; stored elements stay in the array until overwritten.
-                front = 0;
-                rear = 0;
-                count = 0;
-            }
+            // The same mutex as Enqueue and Dequeue, so a clear never interleaves with them.
+            mutex.WaitOne();
+            // Only the indices are reset; stored elements stay in the array until overwritten.
+            front = 0;
+            rear = 0;
+            count = 0;
+            mutex.ReleaseMutex();
         }
         /// <summary>
         /// 查看队头元素

@@ -44,19 +44,19 @@ namespace CxpCapDemo
             // from it below.
             LibScap.scap_set_string(h_card, LibScap.scap_level.scap_interface, "FirmwareMode", "AAAA");
             LibScap.scap_set_integer(h_card, LibScap.scap_level.scap_interface, "DeviceSelector",
-                                        card_index);
+                                        camera_index);
             LibScap.scap_set_string(h_card, LibScap.scap_level.scap_interface,
                                         "CxpLinkConfiguration", "Auto");
 
             // 获取设备基础信息 
             var dev_info = new LibScap.gentl_dev_info { };
             // A failure here only skips the log line; opening continues.
-            if (LibScap.scap_preread_device_info(h_card, 0, ref dev_info))
+            if (LibScap.scap_preread_device_info(h_card, camera_index, ref dev_info))
                 Console.WriteLine("get dev_id is {0}\n", dev_info.DeviceID);
 
             // 根据采集卡数据使用相应采集卡数据流创建相机
 
-            h_scap = LibScap.scap_create_by_camera(h_card, 0);
+            h_scap = LibScap.scap_create_by_camera(h_card, camera_index);
             if (h_scap == IntPtr.Zero)
             {
                 // size passes the buffer's 1024-character capacity to the native call.
@@ -64,6 +64,7 @@ namespace CxpCapDemo
                 var ret = LibScap.scap_get_last_error_info(info, ref size);
                 Console.WriteLine("scap_create_by_camera error is {0}, info:{1}\n", ret, info);
                 Console.WriteLine("Open camera failed, press any key to exit!");
+                LibScap.scap_close_card(h_card);
                 MessageBox.Show("打开相机失败,可尝试切换链接速率", "ERROR", MessageBoxButtons.AbortRetryIgnore);
                 return false;
             }

@@ -128,6 +128,8 @@ namespace DeviceControlProj
             {
                 Console.WriteLine("Open capture card failed, press any key to exit!");
                 Console.ReadKey();
+                scap_close_card(h_capture_card0);
+                scap_done();
                 return;
             }
 

@@ -97,6 +97,17 @@ Public Class Camera
     ''' </summary>
     Private m_isCallbackRegistered As Boolean = False
 
+    ''' <summary>
+    ''' The message callback passed to VkCpStartMsgMonitoring, kept so it is not collected while
+    ''' native code may call it.
+    ''' </summary>
+    Private m_eventCallback As EventCallBack
+
+    ''' <summary>
+    ''' The context block of each channel's grab, freed once that grab has stopped.
+    ''' </summary>
+    Private m_grabContexts As New Dictionary(Of UInteger, IntPtr)
+
     Sub New(camera As IntPtr)
         m_camera = camera
         m_isCallbackRegistered = False
@@ -209,18 +220,34 @@ Public Class Camera
         ctx.callback = callback
 
         ' The block is allocated in unmanaged memory so its address stays fixed while native
-        ' grabbing uses it.
+        ' grabbing uses it; it is freed when the grab fails to start or is stopped.
         Dim pcontext As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(ctx))
         Marshal.StructureToPtr(ctx, pcontext, True)
 
-        Return VkStartGrab(m_camera, timeout, channel, pcontext)
+        Dim ret As Integer = VkStartGrab(m_camera, timeout, channel, pcontext)
+        Dim old As IntPtr
+        If ret <> 0 Then
+            Marshal.FreeHGlobal(pcontext)
+        Else
+            ' A grab that ended without VkCpStopGrab (a lost connection) left its block here.
+            If m_grabContexts.TryGetValue(channel, old) Then Marshal.FreeHGlobal(old)
+            m_grabContexts(channel) = pcontext
+        End If
+        Return ret
     End Function
 
     Public Function VkCpStopGrab(channel As UInteger) As Integer
-        Return VkStopGrab(m_camera, channel)
+        Dim ret As Integer = VkStopGrab(m_camera, channel)
+        Dim pcontext As IntPtr
+        If ret = 0 AndAlso m_grabContexts.TryGetValue(channel, pcontext) Then
+            Marshal.FreeHGlobal(pcontext)
+            m_grabContexts.Remove(channel)
+        End If
+        Return ret
     End Function
 
     Public Function VkCpStartMsgMonitoring(callback As EventCallBack, context As IntPtr) As Integer
+        m_eventCallback = callback
         Return VkStartMsgMonitor(m_camera, callback, context)
     End Function
 

@@ -58,6 +58,7 @@ Public Class Node
                 oNode = New Node(tempNode)
                 nodeList.Add(oNode)
             Next
+            Marshal.FreeHGlobal(unManageNodeArray)
         End If
         Return errCode
     End Function
@@ -248,6 +249,7 @@ Public Class Node
             enumArr(index) = System.Text.Encoding.Default.GetString(enumEntries(index).entry, 0, enumEntries(index).entry.Length)
             enumArr(index) = enumArr(index).TrimEnd(Chr(0))
         Next
+        Runtime.InteropServices.Marshal.FreeHGlobal(unManagedEnumArray)
 
         Return errCode
     End Function

@@ -24,9 +24,8 @@ namespace VisionKitApi
         /// </summary>
         private static Dictionary<IntPtr, Dictionary<UInt32, CallbackFunction>> dicCallBack = new Dictionary<IntPtr, Dictionary<UInt32, CallbackFunction>>();
         /// <summary>
-        /// Declared but never filled in the shown code; the disconnect delegate passed to
-        /// VkCpConnectCamera is not stored here, so the caller must keep it alive for as long as
-        /// the native side may call it.
+        /// Holds the disconnect delegate passed to VkCpConnectCamera for each handle, so it is not
+        /// collected while the native side may call it.
         /// </summary>
         private static Dictionary<IntPtr, DisConnectCallbackFunc> dicDisconnectCallBack = new Dictionary<IntPtr, DisConnectCallbackFunc>();
         /// <summary>
@@ -35,6 +34,8 @@ namespace VisionKitApi
         /// </summary>
         private static CallbackFunc _callBcak = new CallbackFunc(ImageCallBack);
         private static int cameraCnt = 0;
+        private Dictionary<UInt32, IntPtr> grabContexts = new Dictionary<UInt32, IntPtr>();
+        private MsgCallbackFunc msgCallBack;
 
         #region camera 导入dll
         [DllImport("VisionKitApi.dll", CallingConvention = CallingConvention.Cdecl)]
@@ -141,14 +142,17 @@ namespace VisionKitApi
             contextA cu = (contextA)Marshal.PtrToStructure(context, typeof(contextA));
             // A frame for a camera or channel with no registered delegate is dropped silently
             // after its Image wrapper is built; after VkCpCameraRelease removes a camera's entry,
-            // late frames for it land here too.
-            if (dicCallBack.ContainsKey(cu.camera))
+            // late frames for it land here too. The delegate is looked up under the lock that
+            // registration and release take, and called outside it.
+            CallbackFunction func = null;
+            lock (dicCallBack)
             {
-                if (dicCallBack[cu.camera].ContainsKey(cu.channel))
+                if (dicCallBack.ContainsKey(cu.camera))
                 {
-                    dicCallBack[cu.camera][cu.channel](img, cu.context);
+                    dicCallBack[cu.camera].TryGetValue(cu.channel, out func);
                 }
             }
+            func?.Invoke(img, cu.context);
         }
 
         /// <summary>
@@ -165,15 +169,14 @@ namespace VisionKitApi
         {
             return VkGetCameraType(m_camera);
         }
-        /// <summary>
-        /// The isMax argument is not used; 0 is always passed to the native call.
-        /// </summary>
         public int VkCpSetMaxBaudrateDownXmlSupport(UInt32 isMax)
         {
-            return VkSetMaxBaudrateDownXmlSupport(m_camera, 0);
+            return VkSetMaxBaudrateDownXmlSupport(m_camera, isMax);
         }
         public int VkCpConnectCamera(DisConnectCallbackFunc callback, IntPtr context)
         {
+            lock (dicDisconnectCallBack)
+                dicDisconnectCallBack[m_camera] = callback;
             return VkConnectCamera(m_camera, callback, context);
         }
         /// <summary>
@@ -197,6 +200,8 @@ namespace VisionKitApi
         }
         public int VkCpStartMsgMonitor(MsgCallbackFunc func, IntPtr context)
         {
+            // Kept so the delegate is not collected while the native side may call it.
+            msgCallBack = func;
             return VkStartMsgMonitor(m_camera, func, context);
         }
         public int VkCpStopMsgMonitor()
@@ -209,24 +214,27 @@ namespace VisionKitApi
         /// </summary>
         public int VkCpCallBackRegister(UInt32 channel, CallbackFunction func)
         {
-            if (dicCallBack.ContainsKey(m_camera))
+            lock (dicCallBack)
             {
-                // A second registration for the same camera and channel keeps the first delegate;
-                // the new func is ignored, though the native registration call is still made.
-                if (dicCallBack[m_camera].ContainsKey(channel))
+                if (dicCallBack.ContainsKey(m_camera))
                 {
-
+                    // A second registration for the same camera and channel replaces the first
+                    // delegate.
+                    if (dicCallBack[m_camera].ContainsKey(channel))
+                    {
+                        dicCallBack[m_camera][channel] = func;
+                    }
+                    else
+                    {
+                        dicCallBack[m_camera].Add(channel, func);
+                    }
                 }
                 else
                 {
-                    dicCallBack[m_camera].Add(channel, func);
+                    Dictionary<UInt32, CallbackFunction> tmp = new Dictionary<uint, CallbackFunction>();
+                    tmp.Add(channel, func);
+                    dicCallBack.Add(m_camera, tmp);
                 }
-            }
-            else
-            {
-                Dictionary<UInt32, CallbackFunction> tmp = new Dictionary<uint, CallbackFunction>();
-                tmp.Add(channel, func);
-                dicCallBack.Add(m_camera, tmp);
             }
 
             return VkRegisterCallBack(m_camera, channel, _callBcak);
@@ -247,16 +255,34 @@ namespace VisionKitApi
             cu.context = context;
 
             // The context block is copied into unmanaged memory because the native library hands
-            // it back to ImageCallBack on another call; it must outlive the grab, and nothing here
-            // frees it, so each call to this method allocates a new block.
+            // it back to ImageCallBack on another call; it must outlive the grab, so it is kept
+            // per channel and freed once that channel's grab has stopped.
             Int32 size = Marshal.SizeOf(cu);
             IntPtr ptr = Marshal.AllocHGlobal(size);
             Marshal.StructureToPtr(cu, ptr, true);
-            return VkStartGrab(m_camera, timeout, channel, ptr);
+            int ret = VkStartGrab(m_camera, timeout, channel, ptr);
+            IntPtr old;
+            if (ret != 0)
+                Marshal.FreeHGlobal(ptr);
+            else
+            {
+                // A grab that ended without VkCpStopGrab (a lost connection) left its block here.
+                if (grabContexts.TryGetValue(channel, out old))
+                    Marshal.FreeHGlobal(old);
+                grabContexts[channel] = ptr;
+            }
+            return ret;
         }
         public int VkCpStopGrab(UInt32 channel)
         {
-            return VkStopGrab(m_camera, channel);
+            int ret = VkStopGrab(m_camera, channel);
+            IntPtr ptr;
+            if (ret == 0 && grabContexts.TryGetValue(channel, out ptr))
+            {
+                Marshal.FreeHGlobal(ptr);
+                grabContexts.Remove(channel);
+            }
+            return ret;
         }
         /// <summary>
         /// As with VkCpIsConnected, 0 from the native call maps to true and every other value to
@@ -324,9 +350,12 @@ namespace VisionKitApi
         /// </summary>
         public void VkCpCameraRelease()
         {
-            if (dicCallBack.ContainsKey(m_camera))
+            lock (dicCallBack)
             {
-                dicCallBack.Remove(m_camera);             
+                if (dicCallBack.ContainsKey(m_camera))
+                {
+                    dicCallBack.Remove(m_camera);
+                }
             }
             VkCameraRelease(m_camera);
         }
@@ -422,8 +451,8 @@ namespace VisionKitApi
         }
         /// <summary>
         /// Two-pass query: the first call with a null buffer only reports the entry count, and the
-        /// second fills a buffer sized for that count. Enumarray must hold at least that many
-        /// elements or the copy loop throws.
+        /// second fills a buffer sized for that count, which comes back in enumCount. Enumarray
+        /// must hold at least that many elements or the copy loop throws.
         /// </summary>
         public int VkCpGetCameraFeatureEnumArray(string featureName, string[] Enumarray, ref Int32 enumCount)
         {
@@ -434,18 +463,23 @@ namespace VisionKitApi
             ENUMARRAY[] enumarray = new ENUMARRAY[entryNum];
             IntPtr majorPtr = Marshal.AllocHGlobal(entryNum * Marshal.SizeOf(typeof(ENUMARRAY)));
             //第二次获取枚举值信息
-            ret = VkGetFeatureEnumArray(m_camera, featureName, majorPtr, ref enumCount);
-            for (int i = 0; i < entryNum; i++)
+            ret = VkGetFeatureEnumArray(m_camera, featureName, majorPtr, ref entryNum);
+            enumCount = entryNum;
+            try
             {
-                IntPtr ptempHead = new IntPtr(majorPtr.ToInt64() + i * Marshal.SizeOf(typeof(ENUMARRAY)));
-                enumarray[i] = (ENUMARRAY)Marshal.PtrToStructure(ptempHead, typeof(ENUMARRAY));
-                // Each entry's bytes are decoded with the system's default ANSI code page; any
-                // padding bytes in the fixed-size field stay in the resulting string.
-                Enumarray[i] = Encoding.Default.GetString(enumarray[i].entry);
+                for (int i = 0; i < entryNum; i++)
+                {
+                    IntPtr ptempHead = new IntPtr(majorPtr.ToInt64() + i * Marshal.SizeOf(typeof(ENUMARRAY)));
+                    enumarray[i] = (ENUMARRAY)Marshal.PtrToStructure(ptempHead, typeof(ENUMARRAY));
+                    // Each entry's bytes are decoded with the system's default ANSI code page, and the
+                    // NUL padding of the fixed-size field is trimmed.
+                    Enumarray[i] = Encoding.Default.GetString(enumarray[i].entry).TrimEnd('\0');
+                }
             }
-            // Freed only on the normal path; an exception while copying entries leaves the buffer
-            // allocated.
-            Marshal.FreeHGlobal(majorPtr);
+            finally
+            {
+                Marshal.FreeHGlobal(majorPtr);
+            }
             return ret;
         }
         public int VkCpExecuteFeatureCommand(string featureName)

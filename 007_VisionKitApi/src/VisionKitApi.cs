@@ -330,25 +330,31 @@ namespace VisionKitApi
             // the block is empty and the loop below does nothing.
             IntPtr pBuffer = Marshal.AllocHGlobal(Marshal.SizeOf(typeof(ENUMARRAY)) * count);
 
-            // The second call fills the buffer. It takes the caller's enumCount, not count, so the
-            // caller decides the value passed in and receives what the library writes back.
-            bRet = VkGetFeatureEnumArray(m_card, featureName, pBuffer, ref enumCount);
-            // The loop runs to the count from the first call. The caller's Enumarray must hold at
-            // least that many slots or the indexer throws.
-            for (int i = 0; i < count; i++)
+            // The second call fills the buffer. It takes count, the capacity the block was sized
+            // for, and the caller receives in enumCount what the library writes back.
+            bRet = VkGetFeatureEnumArray(m_card, featureName, pBuffer, ref count);
+            enumCount = count;
+            // The loop runs to that count. The caller's Enumarray must hold at least that many
+            // slots or the indexer throws.
+            try
             {
-                // Entries are laid out back to back, each Marshal.SizeOf(ENUMARRAY) bytes. ToInt64
-                // keeps the address arithmetic valid on both 32- and 64-bit processes.
-                IntPtr pNode = new IntPtr(pBuffer.ToInt64() + i * Marshal.SizeOf(typeof(ENUMARRAY)));
-                EnumItemArray[i] = (ENUMARRAY)Marshal.PtrToStructure(pNode, typeof(ENUMARRAY));
-                // The whole entry byte array is decoded with the system ANSI code page, so any
-                // padding after the text stays in the resulting string.
-                Enumarray[i] = Encoding.Default.GetString(EnumItemArray[i].entry, 0, EnumItemArray[i].entry.Length);
+                for (int i = 0; i < count; i++)
+                {
+                    // Entries are laid out back to back, each Marshal.SizeOf(ENUMARRAY) bytes. ToInt64
+                    // keeps the address arithmetic valid on both 32- and 64-bit processes.
+                    IntPtr pNode = new IntPtr(pBuffer.ToInt64() + i * Marshal.SizeOf(typeof(ENUMARRAY)));
+                    EnumItemArray[i] = (ENUMARRAY)Marshal.PtrToStructure(pNode, typeof(ENUMARRAY));
+                    // The whole entry byte array is decoded with the system ANSI code page, and the NUL
+                    // padding after the text is trimmed.
+                    Enumarray[i] = Encoding.Default.GetString(EnumItemArray[i].entry, 0, EnumItemArray[i].entry.Length).TrimEnd('\0');
+                }
             }
-
-            // The block comes from AllocHGlobal and must be released with FreeHGlobal. This line
-            // runs only if nothing above throws.
-            Marshal.FreeHGlobal(pBuffer);
+            finally
+            {
+                // The block comes from AllocHGlobal and must be released with FreeHGlobal, even
+                // when the loop above throws.
+                Marshal.FreeHGlobal(pBuffer);
+            }
             return bRet;
         }
 

@@ -1043,16 +1043,17 @@ int VkSetFeatureEnum(void *h, const char *name, uintptr_t v)
 {
     FEATURE_CALL(h, name, r = is_card_handle(h) ? set_enum_index(f, (uint32_t)v) : set_enum_name(f, (const char *)v));
 }
-/* A null buffer asks for the count only; otherwise every entry is written as a 256-byte record. */
-static void entry_records(Feature *f, char *buf)
+/* A null buffer asks for the count only; otherwise the first n entries are written as 256-byte records. */
+static void entry_records(Feature *f, char *buf, int n)
 {
-    memset(buf, 0, (size_t)f->nentries * 256);
-    for (int i = 0; i < f->nentries; i++) copy_name(buf + i * 256, 256, f->entries[i]);
+    memset(buf, 0, (size_t)n * 256);
+    for (int i = 0; i < n; i++) copy_name(buf + i * 256, 256, f->entries[i]);
 }
+/* *count is the buffer's capacity in records on the way in and the number of entries on the way out. */
 int VkGetFeatureEnumArray(void *h, const char *name, char *buf, int32_t *count)
 {
     FEATURE_CALL(h, name, if (!(r = want(f, T_ENUM, 0))) {
-        if (buf) entry_records(f, buf);
+        if (buf) entry_records(f, buf, *count < f->nentries ? (*count > 0 ? *count : 0) : f->nentries);
         *count = f->nentries;
     });
 }
@@ -1125,7 +1126,7 @@ int VkGetNodeEnumEntrys(void *node, void *list, uint32_t *size)
 {
     FEATURE_NODE(node, if (!(r = want(f, T_ENUM, 0))) {
 #ifdef VB_CONTRACT
-        if (list) entry_records(f, list);
+        if (list) entry_records(f, list, f->nentries);
 #else
         for (int i = 0; list && i < f->nentries; i++) ((void **)list)[i] = &f->en[i];
 #endif

@@ -43,6 +43,25 @@ namespace VisionKitDemos.Tests
         }
 
         [Fact]
+        public void ReEnumeratingDropsTheReleasedCameraAndAFailedEnumerationCanBeRetried()
+        {
+            Connect();
+            Click(form, "enumBtn_Click");
+            Assert.Null(form.CurrentCamera);
+            Assert.Equal("Disconnected", Get<Label>(form, "devStatusTip").Text);
+            Assert.True(WaitFor(() => DeviceList.Items.Count == 4));
+
+            var manager = Get<CardManager>(form, "_cardMgr");
+            form.GetType().GetField("_cardMgr", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).SetValue(form, null);
+            var boxes = Boxes(() => Click(form, "enumBtn_Click"), 500);
+            Assert.Single(boxes);
+            Assert.StartsWith("枚举失败: ", boxes[0]);
+            Assert.Empty(DeviceList.Items);
+            Assert.True(Get<Button>(form, "enumBtn").Enabled);
+            form.GetType().GetField("_cardMgr", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).SetValue(form, manager);
+        }
+
+        [Fact]
         public void ConnectFillsTheParameters()
         {
             Connect();
@@ -50,6 +69,7 @@ namespace VisionKitDemos.Tests
             Assert.Equal("5000", Get<TextBox>(form, "exposureText").Text);
             Assert.Equal("10", Get<TextBox>(form, "frameRateText").Text);
             Assert.Equal(3, Get<ComboBox>(form, "pixelFormatCombo").Items.Count);
+            Assert.Equal("Mono8", Get<ComboBox>(form, "pixelFormatCombo").Text);
 
             Click(form, "disconnectBtn_Click");
             Assert.Equal("Disconnected", Get<Label>(form, "devStatusTip").Text);
@@ -82,10 +102,18 @@ namespace VisionKitDemos.Tests
             Click(form, "getParamBtn_Click");
             Assert.Equal("7000", Get<TextBox>(form, "exposureText").Text);
             Assert.Equal("20", Get<TextBox>(form, "gainText").Text);
-            Assert.StartsWith("Mono12", pixelFormat.Text);
+            Assert.Equal("Mono12", pixelFormat.Text);
 
             Get<TextBox>(form, "exposureText").Text = "5";
             Assert.Equal(new[] { "设置曝光时间失败: Error = 0xFFFFFFFFFA000006" }, Boxes(() => Click(form, "setParamBtn_Click")));
+            Get<TextBox>(form, "exposureText").Text = "70.5";
+            Get<TextBox>(form, "gainText").Text = "30";
+            pixelFormat.SelectedIndex = -1;
+            pixelFormat.Text = "Mono16";
+            Assert.Equal(new[] { "设置曝光时间失败: Error = 0xFFFFFFFFFFFFFFFF", "设置像素格式失败: Error = 0xFFFFFFFFFA000006" }, Boxes(() => Click(form, "setParamBtn_Click")));
+            Click(form, "getParamBtn_Click");
+            Assert.Equal("30", Get<TextBox>(form, "gainText").Text);
+
             Get<TextBox>(form, "exposureText").Text = "5000";
             pixelFormat.SelectedIndex = 0;
             Click(form, "setParamBtn_Click");
@@ -100,6 +128,7 @@ namespace VisionKitDemos.Tests
             Assert.Contains("相机连接断开: Error = 0xFFFFFFFFFFFFFFFF", boxes);
             Assert.Empty(DeviceList.Items);
             Assert.Equal("Disconnected", Get<Label>(form, "devStatusTip").Text);
+            Assert.Null(form.CurrentCamera);
         }
 
         [Fact]

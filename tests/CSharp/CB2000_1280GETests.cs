@@ -104,6 +104,7 @@ namespace VisionKitDemos.Tests
             var boxes = Boxes(() => Click(form, "startGrabBtn_Click"), 1500);
             Assert.Contains("相机连接断开: Error = 0xFFFFFFFFFFFFFFFF", boxes);
             Assert.Empty(Get<ComboBox>(form, "devListBox").Items);
+            Assert.Null(form.CurrentCamera);
         }
     }
 }

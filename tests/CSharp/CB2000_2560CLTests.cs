@@ -134,6 +134,28 @@ namespace VisionKitDemos.Tests
             Assert.Contains("相机连接断开: Error = 0xFFFFFFFFFFFFFFFF", boxes);
             Assert.Empty(Get<ComboBox>(form, "sgListBox").Items);
             Assert.Equal("Disconnected", Get<Label>(form, "sgStatusTip").Text);
+            Assert.Null(form.CurrentCamera);
+        }
+
+        [Fact]
+        public void UnchosenListsAndBadTextAreReportedAndTheCameraKeepsItsOwnContext()
+        {
+            Click(form, "sgConnectBtn_Click");
+            ConnectCamera();
+            Get<ComboBox>(form, "camScanTypeBox").SelectedIndex = -1;
+            Get<TextBox>(form, "frameTriggerRateEdit").Text = "fast";
+            Assert.Equal(new[] { "设置Internal Frame Trigger Actual Freq (Hz)失败: Error = 0xFFFFFFFFFFFFFFFF" }, Boxes(() => Click(form, "sgSetParamBtn_Click")));
+            Assert.Equal("AreaScan", Get<ComboBox>(form, "camScanTypeBox").Text);
+
+            Get<ComboBox>(form, "triModeCombo").SelectedIndex = -1;
+            ComboBox pixelFormat = Get<ComboBox>(form, "pixelFormatCombo");
+            pixelFormat.SelectedIndex = -1;
+            pixelFormat.Text = "Mono16";
+            Get<TextBox>(form, "expoEdit").Text = "-5";
+            Assert.Equal(new[] { "设置PixelFormat失败: Error = 0xFFFFFFFFFA000006", "设置Exposure Time失败: Error = 0xFFFFFFFFFFFFFFFF" }, Boxes(() => Click(form, "camSetParamBtn_Click")));
+
+            Click(form, "camDisconnectBtn_Click");
+            Assert.NotEqual(IntPtr.Zero, Get<IntPtr>(form, "_connectContextPtr"));
         }
     }
 }

@@ -43,6 +43,22 @@ namespace VisionKitDemos.Tests
             Assert.Equal(0, queue.Count);
             Assert.Equal(-1, queue.Dequeue(out _));
         }
+
+        [Fact]
+        public void ClearWaitsForAnEnqueueOrDequeueInProgress()
+        {
+            CArrayQueue<int> queue = new CArrayQueue<int>(2);
+            queue.Enqueue(7);
+            Mutex mutex = (Mutex)typeof(CArrayQueue<int>).GetField("mutex", System.Reflection.BindingFlags.Static | System.Reflection.BindingFlags.NonPublic).GetValue(null);
+            mutex.WaitOne();
+            Thread clear = new Thread(queue.ClearQueue);
+            clear.Start();
+            Assert.False(clear.Join(200));
+            Assert.Equal(1, queue.Count);
+            mutex.ReleaseMutex();
+            Assert.True(clear.Join(2000));
+            Assert.Equal(0, queue.Count);
+        }
     }
 
     public class CxpCapClassTests : IDisposable
@@ -59,10 +75,13 @@ namespace VisionKitDemos.Tests
         private void OnFrame(IntPtr context, IntPtr buffer, IntPtr data, ulong size) => Interlocked.Increment(ref frames);
 
         [Fact]
-        public void OpeningAMissingCardFails()
+        public void OpeningAMissingCardOrCameraFails()
         {
             bool opened = true;
             Assert.Equal(new[] { "打开采集卡失败" }, Boxes(() => opened = camera.OpenCam(1, 0)));
+            Assert.False(opened);
+            opened = true;
+            Assert.Equal(new[] { "打开相机失败,可尝试切换链接速率" }, Boxes(() => opened = camera.OpenCam(0, 1)));
             Assert.False(opened);
             Assert.False(Boxes(() => camera.SetCameraByFile("any.cfg")).Count == 0);
         }

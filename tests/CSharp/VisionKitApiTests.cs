@@ -3,6 +3,7 @@ using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Runtime.CompilerServices;
 using System.Threading;
 using VisionKitApi;
 using Xunit;
@@ -35,7 +36,7 @@ namespace VisionKitDemos.Tests
             int count = 0;
             card.VkCpGetCardFeatureEnumArray("CameraScanType", entries, ref count);
             Assert.Equal(2, count);
-            Assert.Equal("LineScan", entries[1].TrimEnd('\0'));
+            Assert.Equal("LineScan", entries[1]);
             card.VkCpCardSetFeatureEnum("CameraScanType", 0);
         }
 
@@ -48,8 +49,7 @@ namespace VisionKitDemos.Tests
                 int count = 0;
                 Assert.Equal(0, device.Camera.VkCpGetCameraFeatureEnumArray("PixelFormat", entries, ref count));
                 Assert.Equal(3, count);
-                Assert.Equal(256, entries[2].Length);
-                Assert.Equal("BayerRG8", entries[2].TrimEnd('\0'));
+                Assert.Equal("BayerRG8", entries[2]);
                 Assert.Null(entries[3]);
             }
         }
@@ -251,13 +251,40 @@ namespace VisionKitDemos.Tests
             }
         }
 
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private static WeakReference ConnectWithADisconnectLambda(Camera camera, List<uint> events)
+        {
+            DisConnectCallbackFunc onLost = (uevent, context) => events.Add(uevent);
+            camera.VkCpConnectCamera(onLost, IntPtr.Zero);
+            return new WeakReference(onLost);
+        }
+
+        [Fact]
+        public void TheDisconnectLambdaOutlivesACollectionAndIsCalledWhenTheCameraDrops()
+        {
+            using (Device device = new Device(connect: false))
+            {
+                List<uint> events = new List<uint>();
+                WeakReference onLost = ConnectWithADisconnectLambda(device.Camera, events);
+                GC.Collect();
+                GC.WaitForPendingFinalizers();
+                Assert.True(onLost.IsAlive);
+                Environment.SetEnvironmentVariable("VISIONKIT_STUB_DROP_AFTER", "1");
+                device.Camera.VkCpStartGrab(0, 1000, IntPtr.Zero);
+                Assert.True(SpinWait.SpinUntil(() => events.Count == 1, 3000));
+                Environment.SetEnvironmentVariable("VISIONKIT_STUB_DROP_AFTER", null);
+            }
+        }
+
         [Fact]
         public void FramesReachTheDelegateOfTheirCameraUntilItIsReleased()
         {
             using (Device first = new Device("GigE camera 0"))
             using (Device second = new Device("GigE camera 1"))
             {
-                int firstFrames = 0, secondFrames = 0;
+                int firstFrames = 0, secondFrames = 0, replacedFrames = 0;
+                Camera.CallbackFunction replaced = (image, context) => { Interlocked.Increment(ref replacedFrames); image.VkCpImageRelease(); };
+                first.Camera.VkCpCallBackRegister(0, replaced);
                 Camera.CallbackFunction onFirst = (image, context) => { Interlocked.Increment(ref firstFrames); image.VkCpImageRelease(); };
                 Camera.CallbackFunction onSecond = (image, context) => { Interlocked.Increment(ref secondFrames); image.VkCpImageRelease(); };
                 first.Camera.VkCpCallBackRegister(0, onFirst);
@@ -266,6 +293,7 @@ namespace VisionKitDemos.Tests
                 Thread.Sleep(250);
                 first.Camera.VkCpStopGrab(0);
                 Assert.True(firstFrames > 0);
+                Assert.Equal(0, replacedFrames);
                 Assert.Equal(0, secondFrames);
 
                 second.Camera.VkCpStartGrab(1, 1000, IntPtr.Zero);

@@ -192,16 +192,26 @@ Public Class CameraTests
         cam.VkCpDisConnect()
     End Sub
 
-    <Fact>
-    Public Sub MessageMonitorReportsEachFrame()
-        Dim cam As Camera = Open()
-        Dim messages As New List(Of String)
+    ' Starts monitoring with a callback that nothing but the library keeps.
+    <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.NoInlining)>
+    Private Shared Function StartMonitoring(cam As Camera, messages As List(Of String)) As WeakReference
         Dim onEvent As EventCallBack = Sub(ByRef item As EVENTITEM, data As String, length As UInteger, context As IntPtr)
                                            SyncLock messages
                                                messages.Add(data)
                                            End SyncLock
                                        End Sub
         Assert.Equal(0, cam.VkCpStartMsgMonitoring(onEvent, IntPtr.Zero))
+        Return New WeakReference(onEvent)
+    End Function
+
+    <Fact>
+    Public Sub MessageMonitorReportsEachFrame()
+        Dim cam As Camera = Open()
+        Dim messages As New List(Of String)
+        Dim onEvent As WeakReference = StartMonitoring(cam, messages)
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
+        Assert.True(onEvent.IsAlive)
         Dim onImage As ImageCallBack = Sub(image, context) image.VkCpImageRelease()
         cam.VkCpStartGrab(0, 1000, onImage, IntPtr.Zero)
         Assert.True(WaitFor(Function() messages.Count >= 2))
@@ -209,7 +219,6 @@ Public Class CameraTests
         Assert.Equal(0, cam.VkCpStopMsgMonitoring())
         Assert.Equal("frame 1 sent", messages(0))
         cam.VkCpDisConnect()
-        GC.KeepAlive(onEvent)
     End Sub
 
     <Fact>
