@@ -728,8 +728,8 @@ namespace CB2000_1280GE
 
             //指定存储字符的buf长度
             int iCounts = 20;
-            // iCounts goes in as the capacity of enumArray (20) and comes back as the number of
-            // names filled. That count bounds the loop below.
+            // enumArray has room for 20 names; iCounts comes back as the number of names filled.
+            // That count bounds the loop below.
             string[] enumArray = new string[iCounts];
 
             //获取枚举参数的各个枚举项的名称及数量
