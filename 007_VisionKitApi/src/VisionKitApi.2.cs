@@ -220,14 +220,7 @@ namespace VisionKitApi
                 {
                     // A second registration for the same camera and channel replaces the first
                     // delegate.
-                    if (dicCallBack[m_camera].ContainsKey(channel))
-                    {
-                        dicCallBack[m_camera][channel] = func;
-                    }
-                    else
-                    {
-                        dicCallBack[m_camera].Add(channel, func);
-                    }
+                    dicCallBack[m_camera][channel] = func;
                 }
                 else
                 {
