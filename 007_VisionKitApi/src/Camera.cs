@@ -32,7 +32,7 @@ namespace VisionKitApi
         /// Held in a static field so the delegate passed to native code is never collected while
         /// the library can still call it; one shared instance serves every camera and channel.
         /// </summary>
-        private static CallbackFunc _callBcak = new CallbackFunc(ImageCallBack);
+        private static CallbackFunc _callBack = new CallbackFunc(ImageCallBack);
         private static int cameraCnt = 0;
         private Dictionary<UInt32, IntPtr> grabContexts = new Dictionary<UInt32, IntPtr>();
         private MsgCallbackFunc msgCallBack;
@@ -89,13 +89,13 @@ namespace VisionKitApi
         [DllImport("VisionKitApi.dll", CallingConvention = CallingConvention.Cdecl)]
         static extern Int32 VkGetFeatureInfo(IntPtr camera, string featureName, ref FEATURETYPEINFO featureType);
         [DllImport("VisionKitApi.dll", CallingConvention = CallingConvention.Cdecl)]
-        static extern Int32 VkGetFeatureType(IntPtr CardHandle, string featureName, ref UInt64 type);
+        static extern Int32 VkGetFeatureType(IntPtr camera, string featureName, ref UInt64 type);
         [DllImport("VisionKitApi.dll", CallingConvention = CallingConvention.Cdecl)]
-        static extern Int32 VkGetFeatureAccessMode(IntPtr CardHandle, string featureName, ref UInt64 accessMode);
+        static extern Int32 VkGetFeatureAccessMode(IntPtr camera, string featureName, ref UInt64 accessMode);
         [DllImport("VisionKitApi.dll", CallingConvention = CallingConvention.Cdecl)]
-        static extern Int32 VkGetFeatureIntRange(IntPtr CardHandle, string featureName, ref UInt64 min, ref UInt64 max);
+        static extern Int32 VkGetFeatureIntRange(IntPtr camera, string featureName, ref UInt64 min, ref UInt64 max);
         [DllImport("VisionKitApi.dll", CallingConvention = CallingConvention.Cdecl)]
-        static extern Int32 VkGetFeatureIntStep(IntPtr CardHandle, string featureName, ref UInt64 step);
+        static extern Int32 VkGetFeatureIntStep(IntPtr camera, string featureName, ref UInt64 step);
         [DllImport("VisionKitApi.dll", CallingConvention = CallingConvention.Cdecl)]
         static extern Int32 VkGetFeatureInt(IntPtr camera, string featureName, ref UInt64 featureValue);
         [DllImport("VisionKitApi.dll", CallingConvention = CallingConvention.Cdecl)]
@@ -230,7 +230,7 @@ namespace VisionKitApi
                 }
             }
 
-            return VkRegisterCallBack(m_camera, channel, _callBcak);
+            return VkRegisterCallBack(m_camera, channel, _callBack);
         }
         public int VkCpUnfullyFrameIsUse(UInt32 isUsed)
         {
@@ -330,9 +330,7 @@ namespace VisionKitApi
             // in that case.
             if (image != 0)
             {
-                Image ret = new Image(image);
-                
-                return ret;
+                return new Image(image);
             }
             else
                 return null;
@@ -423,8 +421,7 @@ namespace VisionKitApi
         /// </summary>
         public int VkCpGetFeatureString(string featureName, ref byte featureValue)
         {
-           var result = VkGetFeatureString(m_camera, featureName, ref featureValue);
-            return result;
+            return VkGetFeatureString(m_camera, featureName, ref featureValue);
         }
         public int VkCpSetFeatureString(string featureName, string featureValue)
         {
@@ -483,10 +480,7 @@ namespace VisionKitApi
         {
             // The native node pointer is wrapped without a check, so a zero handle still yields a
             // Node object.
-            IntPtr node = VkGetRootNode(m_camera);
-            Node nodeObj;
-            nodeObj = new Node(node);
-            return nodeObj;
+            return new Node(VkGetRootNode(m_camera));
         }
     }
 
@@ -551,21 +545,13 @@ namespace VisionKitApi
         {
             uint ret = VkUnpack2Image8(m_image);
             if (ret == 0) return null;
-            else
-            {
-                Image tmp = new Image(ret);
-                return tmp;
-            }
+            else return new Image(ret);
         }
         public Image VkCpAreaBayerRGDecode()
         {
             uint ret = VkAreaBayerRGDecode(m_image);
             if (ret == 0) return null;
-            else
-            {
-                Image tmp = new Image(ret);
-                return tmp;
-            }
+            else return new Image(ret);
         }
         /// <summary>
         /// Unlike the unpack and area decode methods, the line decode and binning methods wrap the
@@ -574,25 +560,21 @@ namespace VisionKitApi
         /// </summary>
         public Image VkCpLineBayerRGDecode(bool isMirror)
         {
-            int rMirror = new int();
             // The native side takes the mirror flag as an int, so true becomes 1 and false becomes
             // 0.
-            rMirror = Convert.ToInt32(isMirror);
+            int rMirror = Convert.ToInt32(isMirror);
             uint ret = VkLineBayerRGDecode(rMirror, m_image);
-            Image tmp = new Image(ret);
-            return tmp;
+            return new Image(ret);
         }
         public Image VkCpBinning2X1()
         {
             uint ret = VkBinning2X1(m_image);
-            Image tmp = new Image(ret);
-            return tmp;
+            return new Image(ret);
         }
         public Image VkCpBinning2X2()
         {
             uint ret = VkBinning2X2(m_image);
-            Image tmp = new Image(ret);
-            return tmp;
+            return new Image(ret);
         }
         public void VkCpImageRelease()
         {

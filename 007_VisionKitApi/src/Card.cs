@@ -36,8 +36,7 @@ namespace VisionKitApi
             IntPtr pStr = VkGetVersion();
             // The native result is read as a null-terminated ANSI string. The pointer is not freed
             // here, so the library keeps ownership of that memory.
-            string s = Marshal.PtrToStringAnsi(pStr).ToString();
-            return s;
+            return Marshal.PtrToStringAnsi(pStr);
         }
 
         public int VkCpEnumCard(Device_Type deviceType)
@@ -61,9 +60,7 @@ namespace VisionKitApi
         /// </summary>
         public Card VkCpGetCard(string pcCardName)
         {
-            IntPtr n = VkGetCard(pcCardName);
-            Card c = new Card(n);
-            return c;
+            return new Card(VkGetCard(pcCardName));
         }
 
         public int VkCpDeviceRelease()
@@ -87,9 +84,7 @@ namespace VisionKitApi
         /// </summary>
         public Camera VkCpGetCameraByName(string pcCameraName)
         {
-            IntPtr n = VkGetCameraByName(pcCameraName);
-            Camera c = new Camera(n);
-            return c;
+            return new Camera(VkGetCameraByName(pcCameraName));
         }
     }
 
@@ -204,9 +199,7 @@ namespace VisionKitApi
         /// </summary>
         public Camera VkCpGetCamera(string pcCameraName)
         {
-            IntPtr n = VkGetCamera(m_card, pcCameraName);
-            Camera c = new Camera(n);
-            return c;
+            return new Camera(VkGetCamera(m_card, pcCameraName));
         }
 
         /// <summary>
