@@ -183,15 +183,15 @@ namespace CB2000_2560CL
             _currentCamera = null;
 
             // 查找采集卡及其相机
-            var CAM_TYPE_COUNT = _cardMgr.VkCpEnumCameraByType((int)VisionKitApi.CAMERA_TYPE.CAMERA_TYPE_COUNT);
-            for (int i = 0; i < CAM_TYPE_COUNT; i++)
+            var deviceCount = _cardMgr.VkCpEnumCameraByType((int)VisionKitApi.CAMERA_TYPE.CAMERA_TYPE_COUNT);
+            for (int i = 0; i < deviceCount; i++)
             {
                 // 相机或采集卡名称
-                byte[] featureName = new byte[128];
-                // The native side writes at most featureName.Length bytes from the first element.
+                byte[] nameBuffer = new byte[128];
+                // The native side writes at most nameBuffer.Length bytes from the first element.
                 // Trailing NULs are trimmed and empty names skipped.
-                _cardMgr.VkCpGetCameraNameByIndex(i, ref featureName[0], featureName.Length);
-                string name = System.Text.Encoding.ASCII.GetString(featureName).TrimEnd('\0');
+                _cardMgr.VkCpGetCameraNameByIndex(i, ref nameBuffer[0], nameBuffer.Length);
+                string name = System.Text.Encoding.ASCII.GetString(nameBuffer).TrimEnd('\0');
 
                 if (!string.IsNullOrEmpty(name))
                 {
@@ -242,12 +242,12 @@ namespace CB2000_2560CL
             IntPtr pContext = Marshal.AllocHGlobal(Marshal.SizeOf(context));
             Marshal.StructureToPtr(context, pContext, false);
 
-            var reslut = _currentSGCard.VkCpConnectCamera(_sgDisconnectCallbackDelegate, pContext);
-            if (reslut != 0)
+            var result = _currentSGCard.VkCpConnectCamera(_sgDisconnectCallbackDelegate, pContext);
+            if (result != 0)
             {
                 // Nothing holds the block after a failed connect.
                 Marshal.FreeHGlobal(pContext);
-                ShowErrorMsg("采集卡打开失败", reslut);
+                ShowErrorMsg("采集卡打开失败", result);
                 return;
             }
 
@@ -256,37 +256,37 @@ namespace CB2000_2560CL
             _connectContextPtr = pContext;
 
             // 可变帧长
-            reslut = _currentSGCard.VkCpSupportVariableFrame(1);
-            if (reslut != 0)
+            result = _currentSGCard.VkCpSupportVariableFrame(1);
+            if (result != 0)
             {
-                ShowErrorMsg("可变帧长设置失败", reslut);
+                ShowErrorMsg("可变帧长设置失败", result);
                 UpdateUI();
                 return;
             }
 
             // 采集模式
-            reslut = _currentSGCard.VkCpSetGrabMode(VisionKitApi.GRAB_MODE.GRAB_MODE_CALLBACK);
-            if (reslut != 0)
+            result = _currentSGCard.VkCpSetGrabMode(VisionKitApi.GRAB_MODE.GRAB_MODE_CALLBACK);
+            if (result != 0)
             {
-                ShowErrorMsg("采集模式设置失败", reslut);
+                ShowErrorMsg("采集模式设置失败", result);
                 UpdateUI();
                 return;
             }
 
             // 初始化内存池
-            reslut = _currentSGCard.VkCpMemoryPoolInit(50, VisionKitApi.POOL_TYPE.EASY_MEMORY_POOL);
-            if (reslut != 0)
+            result = _currentSGCard.VkCpMemoryPoolInit(50, VisionKitApi.POOL_TYPE.EASY_MEMORY_POOL);
+            if (result != 0)
             {
-                ShowErrorMsg("初始化图像内存池失败", reslut);
+                ShowErrorMsg("初始化图像内存池失败", result);
                 UpdateUI();
                 return;
             }
 
             // 注册图像回调
-            reslut = _currentSGCard.VkCpCallBackRegister(0, _imageCallbackDelegate);
-            if (reslut != 0)
+            result = _currentSGCard.VkCpCallBackRegister(0, _imageCallbackDelegate);
+            if (result != 0)
             {
-                ShowErrorMsg("图像采集回调注册失败", reslut);
+                ShowErrorMsg("图像采集回调注册失败", result);
                 UpdateUI();
                 return;
             }
@@ -304,11 +304,11 @@ namespace CB2000_2560CL
             if (_currentSGCard == null) return;
 
             // Cleanup continues even when disconnect fails.
-            var reslut = _currentSGCard.VkCpDisconnectCamera();
+            var result = _currentSGCard.VkCpDisconnectCamera();
 
-            if (reslut != 0)
+            if (result != 0)
             {
-                ShowErrorMsg("采集卡关闭失败", reslut);
+                ShowErrorMsg("采集卡关闭失败", result);
             }
 
             // 清除上下文
@@ -356,13 +356,13 @@ namespace CB2000_2560CL
 
                 _grabContextPtr = pContext;
 
-                var reslut = _currentSGCard.VkCpStartGrab(0, 50000, pContext);
-                if (reslut != 0)
+                var result = _currentSGCard.VkCpStartGrab(0, 50000, pContext);
+                if (result != 0)
                 {
                     // On failure the context is freed at once.
                     Marshal.FreeHGlobal(pContext);
                     _grabContextPtr = IntPtr.Zero;
-                    ShowErrorMsg("开始图像采集失败", reslut);
+                    ShowErrorMsg("开始图像采集失败", result);
                 }
 
                 UpdateUI();
@@ -374,10 +374,10 @@ namespace CB2000_2560CL
             if (_currentSGCard == null) return;
 
             // The grab context is freed below whatever the stop result is.
-            var reslut = _currentSGCard.VkCpStopGrab(0);
-            if (reslut != 0)
+            var result = _currentSGCard.VkCpStopGrab(0);
+            if (result != 0)
             {
-                ShowErrorMsg("停止图像采集失败", reslut);
+                ShowErrorMsg("停止图像采集失败", result);
             }
 
             // 清除上下文
@@ -394,10 +394,10 @@ namespace CB2000_2560CL
         {
             if (_currentSGCard == null) return;
 
-            var reslut = SaveImageToFile(SAVE_IMAGE_TYPE.Image_Raw);
-            if (reslut != 0)
+            var result = SaveImageToFile(SAVE_IMAGE_TYPE.Image_Raw);
+            if (result != 0)
             {
-                ShowErrorMsg("保存Raw图像失败", reslut);
+                ShowErrorMsg("保存Raw图像失败", result);
             }
         }
 
@@ -405,10 +405,10 @@ namespace CB2000_2560CL
         {
             if (_currentSGCard == null) return;
 
-            var reslut = SaveImageToFile(SAVE_IMAGE_TYPE.Image_Bmp);
-            if (reslut != 0)
+            var result = SaveImageToFile(SAVE_IMAGE_TYPE.Image_Bmp);
+            if (result != 0)
             {
-                ShowErrorMsg("保存Bmp图像失败", reslut);
+                ShowErrorMsg("保存Bmp图像失败", result);
             }
         }
 
@@ -416,10 +416,10 @@ namespace CB2000_2560CL
         {
             if (_currentSGCard == null) return;
 
-            var reslut = SaveImageToFile(SAVE_IMAGE_TYPE.Image_Jpeg);
-            if (reslut != 0)
+            var result = SaveImageToFile(SAVE_IMAGE_TYPE.Image_Jpeg);
+            if (result != 0)
             {
-                ShowErrorMsg("保存Jpeg图像失败", reslut);
+                ShowErrorMsg("保存Jpeg图像失败", result);
             }
         }
 
@@ -427,10 +427,10 @@ namespace CB2000_2560CL
         {
             if (_currentSGCard == null) return;
 
-            var reslut = SaveImageToFile(SAVE_IMAGE_TYPE.Image_Tif);
-            if (reslut != 0)
+            var result = SaveImageToFile(SAVE_IMAGE_TYPE.Image_Tif);
+            if (result != 0)
             {
-                ShowErrorMsg("保存Tif图像失败", reslut);
+                ShowErrorMsg("保存Tif图像失败", result);
             }
         }
 
@@ -438,10 +438,10 @@ namespace CB2000_2560CL
         {
             if (_currentSGCard == null) return;
 
-            var reslut = SaveImageToFile(SAVE_IMAGE_TYPE.Image_Png);
-            if (reslut != 0)
+            var result = SaveImageToFile(SAVE_IMAGE_TYPE.Image_Png);
+            if (result != 0)
             {
-                ShowErrorMsg("保存Png图像失败", reslut);
+                ShowErrorMsg("保存Png图像失败", result);
             }
         }
 
@@ -611,11 +611,11 @@ namespace CB2000_2560CL
             IntPtr pContext = Marshal.AllocHGlobal(Marshal.SizeOf(context));
             Marshal.StructureToPtr(context, pContext, false);
 
-            var reslut = _currentCamera.VkCpConnectCamera(_camDisconnectCallbackDelegate, pContext);
-            if (reslut != 0)
+            var result = _currentCamera.VkCpConnectCamera(_camDisconnectCallbackDelegate, pContext);
+            if (result != 0)
             {
                 Marshal.FreeHGlobal(pContext);
-                ShowErrorMsg("相机打开失败", reslut);
+                ShowErrorMsg("相机打开失败", result);
                 return;
             }
 
@@ -631,10 +631,10 @@ namespace CB2000_2560CL
         {
             if (_currentCamera == null) return;
 
-            var reslut = _currentCamera.VkCpDisconnectCamera();
-            if (reslut != 0)
+            var result = _currentCamera.VkCpDisconnectCamera();
+            if (result != 0)
             {
-                ShowErrorMsg("相机关闭失败", reslut);
+                ShowErrorMsg("相机关闭失败", result);
             }
 
             // 清除上下文
