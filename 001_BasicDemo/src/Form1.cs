@@ -162,10 +162,10 @@ namespace BasicDemo
                 {
                     // 枚举设备
                     var tempDeviceDic = new Dictionary<string, Camera>();
-                    var cardCount = _cardMgr.VkCpEnumCameraByType((int)Device_Type.DeviceTypeAll);
+                    var cameraCount = _cardMgr.VkCpEnumCameraByType((int)Device_Type.DeviceTypeAll);
 
                     // 遍历设备
-                    for (var i = 0; i < cardCount; i++)
+                    for (var i = 0; i < cameraCount; i++)
                     {
                         var buffer = new byte[128];
                         _cardMgr.VkCpGetCameraNameByIndex(i, ref buffer[0], buffer.Length);
@@ -175,10 +175,10 @@ namespace BasicDemo
 
                         if (!string.IsNullOrEmpty(name))
                         {
-                            var card = _cardMgr.VkCpGetCameraByName(name);
+                            var camera = _cardMgr.VkCpGetCameraByName(name);
                             // A duplicate name makes Add throw, which lands in the catch below and
                             // discards the whole list.
-                            tempDeviceDic.Add(name, card);
+                            tempDeviceDic.Add(name, camera);
                         }
                     }
 

@@ -150,7 +150,7 @@ namespace CB2000_1280GE
             _currentCamera = null;
 
             //重新枚举连接的相机
-            int iCameraCounts = _cardMgr.VkCpEnumCameraByType(8);
+            int iCameraCounts = _cardMgr.VkCpEnumCameraByType((int)Device_Type.DeviceTypeGigE);
             for (int i = 0; i < iCameraCounts; ++i)
             {
                 //根据搜索到的节点数目进行扫描
@@ -786,12 +786,12 @@ namespace CB2000_1280GE
             box.Clear();
 
             //获取属性值
-            double iValue = 0;
-            int iRet = dev.VkCpGetFeatureDouble(feature, ref iValue);
+            double dValue = 0;
+            int iRet = dev.VkCpGetFeatureDouble(feature, ref dValue);
             if (0 == iRet)
             {
                 //将值写入文本框
-                box.Text = Convert.ToString(iValue);
+                box.Text = Convert.ToString(dValue);
             }
             else
             {
