@@ -47,16 +47,12 @@ Public Class Node
             ' nodeListSize is passed by reference again, so the loop uses the count this second
             ' call reports.
             errCode = VkGetNodeChildren(m_node, unManageNodeArray, nodeListSize)
-            Dim tempNode As IntPtr
-            Dim oNode As Node
             For index As Int64 = 0 To nodeListSize - 1
                 ' Each handle sits at base + index * stride. With 8-byte handles, index 3 is at
                 ' base + 24. Int64 arithmetic keeps 64-bit addresses intact.
                 Dim ArrayMember As New IntPtr(unManageNodeArray.ToInt64 + (index * lenOfOneNode))
                 NArray(index) = Runtime.InteropServices.Marshal.PtrToStructure(ArrayMember, GetType(NODEARRAY))
-                tempNode = NArray(index).node_
-                oNode = New Node(tempNode)
-                nodeList.Add(oNode)
+                nodeList.Add(New Node(NArray(index).node_))
             Next
             Marshal.FreeHGlobal(unManageNodeArray)
         End If

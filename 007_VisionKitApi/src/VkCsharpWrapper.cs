@@ -451,14 +451,8 @@ namespace VisionKitApi
                     // Byte offset of entry i: the native buffer is a packed array of NODELIST, so
                     // with 8-byte pointers entry 2 starts 16 bytes past the base.
                     IntPtr ptr = new IntPtr(ptrNodeList.ToInt64() + (i * Marshal.SizeOf(typeof(NODELIST))));
-                    one_node[i] = (NODELIST)(Marshal.PtrToStructure(ptr, typeof(NODELIST)));
-
-                    IntPtr temp_node = one_node[i].one_node;
-
-                    //create node;
-                    Node tempNode = new Node(temp_node);
-
-                    nodeList.Add(tempNode);
+                    one_node[i] = (NODELIST)Marshal.PtrToStructure(ptr, typeof(NODELIST));
+                    nodeList.Add(new Node(one_node[i].one_node));
                 }
                 // The unmanaged buffer is freed once the Node wrappers hold copies of the handles;
                 // the handles themselves stay owned by the native library.
@@ -576,14 +570,8 @@ namespace VisionKitApi
                 for (int i = 0; i < nodeListSize; i++)
                 {
                     IntPtr ptr = new IntPtr(ptrNodeList.ToInt64() + (i * Marshal.SizeOf(typeof(NODELIST))));
-                    one_node[i] = (NODELIST)(Marshal.PtrToStructure(ptr, typeof(NODELIST)));
-
-                    IntPtr temp_node = one_node[i].one_node;
-
-                    //create node;
-                    Node tempNode = new Node(temp_node);
-
-                    nodeList.Add(tempNode);
+                    one_node[i] = (NODELIST)Marshal.PtrToStructure(ptr, typeof(NODELIST));
+                    nodeList.Add(new Node(one_node[i].one_node));
                 }
                 Marshal.FreeHGlobal(ptrNodeList);
             }
